@@ -67,13 +67,13 @@ Public Class MasterForm
         b = ScreenCapture.GrabWindow(Me.Handle.ToInt32)
 
         strPath = Environment.GetFolderPath(Environment.SpecialFolder.Desktop)
-        strFileName = strPath & "\screenshot " & I & ".bmp"
+        strFileName = Path.Combine(strPath, "screenshot " & I & ".bmp")
 
         ' Picks the first unused number. If "screenshot 1.bmp" and "screenshot 2.bmp" are on the
         ' desktop, the file is saved as "screenshot 3.bmp".
         Do While File.Exists(strFileName) = True
             I = I + 1
-            strFileName = strPath & "\screenshot " & I & ".bmp"
+            strFileName = Path.Combine(strPath, "screenshot " & I & ".bmp")
         Loop
 
         b.Save(strFileName)

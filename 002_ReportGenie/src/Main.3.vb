@@ -55,11 +55,11 @@ Partial Public Class Main
         sPath = System.Environment.GetFolderPath(Environment.SpecialFolder.Desktop)
 
         'make sure the screenshot isn't already there.
-        Do Until Not File.Exists(sPath & "\screenshot " & iCount & ".bmp")
+        Do Until Not File.Exists(Path.Combine(sPath, "screenshot " & iCount & ".bmp"))
             iCount = iCount + 1
         Loop
 
-        oScreenGrab.Save(sPath & "\screenshot " & iCount.ToString & ".bmp")
+        oScreenGrab.Save(Path.Combine(sPath, "screenshot " & iCount.ToString & ".bmp"))
 
         'Release the object
         oScreenGrab = Nothing
