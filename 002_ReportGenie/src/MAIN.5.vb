@@ -7,7 +7,6 @@ Imports System.Collections
 Imports System.ComponentModel
 Imports System.Windows.Forms
 Imports System.IO
-Imports System.IO.FileMode
 Imports System.Reflection.Assembly
 Imports Microsoft.Win32
 Imports Outlook = Microsoft.Office.Interop.Outlook
