@@ -17,37 +17,22 @@ Public Class MasterFormTests
 
     <Fact>
     Public Sub StartAddsItsItemsToTheSystemMenu()
-        Assert.Equal(StartMenu, Describe(form))
+        AssertStartMenu(form)
     End Sub
 
     <Fact>
     Public Sub AlwaysOnTopTogglesTopMostAndItsCheck()
-        Click(form, 1001)
-        Assert.True(form.TopMost)
-        Assert.True(IsChecked(form, 1001))
-        Click(form, 1001)
-        Assert.False(form.TopMost)
-        Assert.False(IsChecked(form, 1001))
+        AssertAlwaysOnTop(form)
     End Sub
 
     <Fact>
     Public Sub TransparencySetsOpacityAndMovesTheCheck()
-        Click(form, 10050)
-        Assert.Equal(0.5, form.Opacity, 2)
-        Assert.True(IsChecked(form, 10050))
-        Assert.False(IsChecked(form, 10100))
+        AssertTransparency(form)
     End Sub
 
     <Fact>
     Public Sub PrioritySetsTheProcessPriorityAndMovesTheCheck()
-        Try
-            Click(form, 1022)
-            Assert.Equal(ProcessPriorityClass.BelowNormal, Process.GetCurrentProcess.PriorityClass)
-            Assert.True(IsChecked(form, 1022))
-            Assert.False(IsChecked(form, 1023))
-        Finally
-            Process.GetCurrentProcess.PriorityClass = ProcessPriorityClass.Normal
-        End Try
+        AssertPriority(form)
     End Sub
 
     <Fact>

@@ -77,21 +77,63 @@ Public Module SystemMenu
         "Always On Top=1001" & vbLf & "Minimize To Tray=1030" & vbLf & "Screenshot=1031"
 End Module
 
-''' <summary>The two jobs whose checks both programs share word for word.</summary>
+''' <summary>The system-menu jobs, which both programs have word for word.</summary>
 Public Module SharedJobs
+    Public Sub AssertStartMenu(ByVal form As Form)
+        Assert.Equal(StartMenu, Describe(form))
+    End Sub
+
+    ''' <summary>A click sets TopMost and checks the item; a second click clears both.</summary>
+    Public Sub AssertAlwaysOnTop(ByVal form As Form)
+        Click(form, 1001)
+        Assert.True(form.TopMost)
+        Assert.True(IsChecked(form, 1001))
+        Click(form, 1001)
+        Assert.False(form.TopMost)
+        Assert.False(IsChecked(form, 1001))
+    End Sub
+
+    ''' <summary>50% sets Opacity 0.5 and moves the check from 100% to 50%.</summary>
+    Public Sub AssertTransparency(ByVal form As Form)
+        Click(form, 10050)
+        Assert.Equal(0.5, form.Opacity, 2)
+        Assert.True(IsChecked(form, 10050))
+        Assert.False(IsChecked(form, 10100))
+    End Sub
+
+    ''' <summary>Below Normal sets the process's priority class, and the check follows it.</summary>
+    Public Sub AssertPriority(ByVal form As Form)
+        Try
+            Click(form, 1022)
+            Assert.Equal(ProcessPriorityClass.BelowNormal, Process.GetCurrentProcess.PriorityClass)
+            Assert.True(IsChecked(form, 1022))
+            Assert.False(IsChecked(form, 1023))
+        Finally
+            Process.GetCurrentProcess.PriorityClass = ProcessPriorityClass.Normal
+        End Try
+    End Sub
+
     ''' <summary>With "screenshot 1.bmp" and "screenshot 2.bmp" on the desktop, the window is
-    ''' saved as "screenshot 3.bmp", at its own size and with its own pixels.</summary>
+    ''' saved as "screenshot 3.bmp", at its own size and with its own pixels (the control at its
+    ''' centre is coloured first).</summary>
     Public Sub AssertScreenshot(ByVal form As Form)
         Dim desktop As String = NewDesktop()
         IO.File.WriteAllText(IO.Path.Combine(desktop, "screenshot 1.bmp"), "")
         IO.File.WriteAllText(IO.Path.Combine(desktop, "screenshot 2.bmp"), "")
-        form.BackColor = Color.FromArgb(255, 0, 128)
+        Dim target As Control = form
+        Dim point As New Point(form.ClientSize.Width \ 2, form.ClientSize.Height \ 2)
+        Do While target.GetChildAtPoint(point) IsNot Nothing
+            Dim child As Control = target.GetChildAtPoint(point)
+            point = child.PointToClient(target.PointToScreen(point))
+            target = child
+        Loop
+        target.BackColor = Color.FromArgb(255, 0, 128)
         form.Refresh()
         Application.DoEvents()
         Click(form, 1031)
         Using shot As New Bitmap(IO.Path.Combine(desktop, "screenshot 3.bmp"))
             Assert.Equal(WindowSize(form), shot.Size)
-            Assert.Equal(form.BackColor.ToArgb, shot.GetPixel(shot.Width \ 2, shot.Height \ 2).ToArgb)
+            Assert.Equal(target.BackColor.ToArgb, shot.GetPixel(shot.Width \ 2, shot.Height \ 2).ToArgb)
         End Using
     End Sub
 
