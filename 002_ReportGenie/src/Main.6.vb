@@ -66,7 +66,7 @@ Partial Public Class Main
                         ' loop. The While repeats the scan until SQLNeedChange returns False.
                         While SQLNeedChange("connection", ConnName, "")
                             For Each tmpReport In reports.Values
-                                For Each tmpSQL In tmpReport.sqls.Values
+                                For Each tmpSQL In If(tmpReport.sqls, New Hashtable).Values
                                     If tmpSQL.connection = ConnName Then
                                         tmpSQL.connection = newc.name
                                         ' Removing and re-adding stores the updated value under
@@ -194,7 +194,7 @@ Partial Public Class Main
         End If
         ' Deletion is refused while any SQL in any report refers to this connection by name.
         For Each tmpReport In reports.Values
-            For Each tmpSQL In tmpReport.sqls.Values
+            For Each tmpSQL In If(tmpReport.sqls, New Hashtable).Values
                 If tmpSQL.connection = currentNode.Text Then
                     MsgBox("There are reports and SQL statements that are using this connection string, Please remove them first.")
                     Exit Sub

@@ -49,7 +49,7 @@ Partial Public Class Main
       MsgBox("The connection name you have entered could not be found")
       Exit Sub
     End If
-    If myreport.ID Is Nothing Then
+    If myreport Is Nothing OrElse myreport.ID Is Nothing Then
       MsgBox("The report name you have entered could not be found")
       Exit Sub
     End If
@@ -123,7 +123,7 @@ Partial Public Class Main
 
   Private Sub btnSQLTest_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles btnSQLTest.Click
     Dim myConnection As connectionType = connections(cboSQLConnection.Text)
-    If myConnection.ID Is Nothing Then
+    If myConnection Is Nothing OrElse myConnection.ID Is Nothing Then
       MsgBox("Invalid connection setting. If you have changed the connections, please save it before testing")
       Exit Sub
     End If
@@ -273,7 +273,7 @@ Partial Public Class Main
     Dim mysql As sqlType
     If changeType = "connection" Then
       For Each tmpreport In reports.Values
-        For Each mysql In tmpreport.sqls.Values
+        For Each mysql In If(tmpreport.sqls, New Hashtable).Values
           If mysql.connection = oldValue Then Return True
         Next
       Next

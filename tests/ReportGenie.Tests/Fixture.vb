@@ -101,6 +101,23 @@ Public MustInherit Class Fixture
         Return found
     End Function
 
+    ''' <summary>Brings a tab page to the front, as a click on its tab (and its parents') does.</summary>
+    Protected Sub Show(ByVal page As TabPage)
+        Dim control As Control = page
+        Do While control IsNot Nothing
+            If TypeOf control Is TabPage Then CType(control.Parent, TabControl).SelectedTab = CType(control, TabPage)
+            control = control.Parent
+        Loop
+        Application.DoEvents()
+    End Sub
+
+    ''' <summary>Moves the focus into a box and out again, as a user leaving it does.</summary>
+    Protected Sub Leave(ByVal box As Control, ByVal nextBox As Control)
+        box.Focus()
+        nextBox.Focus()
+        Application.DoEvents()
+    End Sub
+
     ''' <summary>Clicks a tree node as the user does.</summary>
     Protected Sub ClickNode(ByVal ParamArray path As String())
         Dim target As TreeNode = Node(path)
@@ -158,7 +175,10 @@ Public MustInherit Class Fixture
     Private Shared Sub Respond(ByVal dialog As Form, ByVal answer As String)
         Dim owner As FieldInfo = dialog.GetType.GetField("owner", BindingFlags.Instance Or BindingFlags.NonPublic)
         Dim fileDialog As Object = If(owner Is Nothing, Nothing, owner.GetValue(dialog))
-        If answer.StartsWith("=") AndAlso TypeOf fileDialog Is FileDialog Then
+        If answer.StartsWith("=") AndAlso TypeOf fileDialog Is FolderBrowserDialog Then
+            CType(fileDialog, FolderBrowserDialog).SelectedPath = answer.Substring(1)
+            PrivateField(Of Button)(fileDialog, "okButton").PerformClick()
+        ElseIf answer.StartsWith("=") AndAlso TypeOf fileDialog Is FileDialog Then
             PrivateField(Of ComboBox)(fileDialog, "fileNameComboBox").Text = answer.Substring(1)
             PrivateField(Of Button)(fileDialog, "openSaveButton").PerformClick()
         ElseIf answer.StartsWith("=") Then
@@ -172,7 +192,40 @@ Public MustInherit Class Fixture
     End Sub
 
     Private Shared Function PrivateField(Of T)(ByVal target As Object, ByVal name As String) As T
-        Return CType(target.GetType.BaseType.GetField(name, BindingFlags.Instance Or BindingFlags.NonPublic).GetValue(target), T)
+        Dim type As Type = target.GetType
+        Do While type.GetField(name, BindingFlags.Instance Or BindingFlags.NonPublic) Is Nothing
+            type = type.BaseType
+        Loop
+        Return CType(type.GetField(name, BindingFlags.Instance Or BindingFlags.NonPublic).GetValue(target), T)
+    End Function
+
+    Private Declare Function dup Lib "libc" (ByVal fd As Integer) As Integer
+    Private Declare Function dup2 Lib "libc" (ByVal fd As Integer, ByVal fd2 As Integer) As Integer
+
+    ''' <summary>What a step writes on standard output, its own and that of the programs it
+    ''' starts (waiting up to five seconds for them to write).</summary>
+    Protected Function Output(ByVal action As Action) As String
+        Dim file As String = Path.Combine(work, "stdout-" & Guid.NewGuid.ToString("N"))
+        Dim console As New StringWriter
+        Dim saved As TextWriter = System.Console.Out
+        Dim stdout As Integer = dup(1)
+        Using stream As New FileStream(file, FileMode.Create, FileAccess.Write, FileShare.ReadWrite)
+            dup2(stream.SafeFileHandle.DangerousGetHandle.ToInt32, 1)
+            System.Console.SetOut(console)
+            Try
+                action()
+                Dim waited As New Stopwatch
+                waited.Start()
+                Do While New FileInfo(file).Length = 0 AndAlso console.ToString = "" AndAlso waited.ElapsedMilliseconds < 5000
+                    Threading.Thread.Sleep(100)
+                Loop
+                Threading.Thread.Sleep(200)
+            Finally
+                System.Console.SetOut(saved)
+                dup2(stdout, 1)
+            End Try
+        End Using
+        Return console.ToString & IO.File.ReadAllText(file)
     End Function
 
     Private Shared Iterator Function Descendants(ByVal parent As Control) As IEnumerable(Of Control)
