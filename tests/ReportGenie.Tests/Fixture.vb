@@ -56,7 +56,7 @@ Public MustInherit Class Fixture
     End Sub
 
     Public Sub Dispose() Implements IDisposable.Dispose
-        If form IsNot Nothing AndAlso Not form.IsDisposed Then form.Close()
+        If form IsNot Nothing AndAlso Not form.IsDisposed Then Answering(Sub() form.Close())
         Application.DoEvents()
     End Sub
 
@@ -136,14 +136,16 @@ Public MustInherit Class Fixture
     End Function
 
     ''' <summary>
-    ''' Runs a step that opens modal dialogs (MsgBox, InputBox, the file dialogs) and answers them
-    ''' in turn as a user would: "OK", "Yes", "No" or "Cancel" clicks that button; "=text" types the
-    ''' text into the dialog's box (an InputBox's answer, a file dialog's file name) and accepts it.
-    ''' Returns what each dialog said.
+    ''' Runs a step that opens modal dialogs (MsgBox, InputBox, the file dialogs, the program's own
+    ''' dialogs) and answers them in turn as a user would: "OK", "Yes", "No", "Close" or "Cancel"
+    ''' clicks that button; "=text" types the text into the dialog's box (an InputBox's answer, a
+    ''' file dialog's file name) and accepts it; an Action(Of Form) looks at the dialog and closes
+    ''' it. Returns what each dialog said: a message box its message, any other dialog its title
+    ''' and labels.
     ''' </summary>
-    Protected Shared Function Answering(ByVal action As Action, ByVal ParamArray answers As String()) As List(Of String)
+    Protected Shared Function Answering(ByVal action As Action, ByVal ParamArray answers As Object()) As List(Of String)
         Dim said As New List(Of String)
-        Dim pending As New Queue(Of String)(answers)
+        Dim pending As New Queue(Of Object)(answers)
         Dim answered As New HashSet(Of Form)
         Dim timer As New Timer With {.Interval = 50}
         AddHandler timer.Tick,
@@ -169,10 +171,16 @@ Public MustInherit Class Fixture
     Private Shared Function DialogText(ByVal dialog As Form) As String
         Dim message As FieldInfo = dialog.GetType.GetField("msgbox_text", BindingFlags.Instance Or BindingFlags.NonPublic)
         If message IsNot Nothing Then Return CStr(message.GetValue(dialog))
-        Return String.Join(" ", Descendants(dialog).OfType(Of Label).Select(Function(l) l.Text))
+        Return String.Join(" | ", {dialog.Text}.Concat(Descendants(dialog).OfType(Of Label).Select(Function(l) l.Text)))
     End Function
 
-    Private Shared Sub Respond(ByVal dialog As Form, ByVal answer As String)
+    Private Shared Sub Respond(ByVal dialog As Form, ByVal reply As Object)
+        If TypeOf reply Is Action(Of Form) Then
+            CType(reply, Action(Of Form))(dialog)
+            dialog.Close()
+            Return
+        End If
+        Dim answer As String = CStr(reply)
         Dim owner As FieldInfo = dialog.GetType.GetField("owner", BindingFlags.Instance Or BindingFlags.NonPublic)
         Dim fileDialog As Object = If(owner Is Nothing, Nothing, owner.GetValue(dialog))
         If answer.StartsWith("=") AndAlso TypeOf fileDialog Is FolderBrowserDialog Then
