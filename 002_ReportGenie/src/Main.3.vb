@@ -402,11 +402,11 @@ err_trap:
         Dim i, j As Integer
 
         trimmed = filename
-        ' Cuts characters off the end until a backslash is reached, leaving the folder with its
-        ' trailing "\". "C:\R\a.xls" becomes "C:\R\". A name with no backslash becomes "", and the
-        ' export stops below.
+        ' Cuts characters off the end until a backslash or the system's directory separator is
+        ' reached, leaving the folder with its trailing separator. "C:\R\a.xls" becomes "C:\R\". A
+        ' name with neither becomes "", and the export stops below.
         For i = Len(trimmed) To 1 Step -1
-            If Mid(trimmed, i, 1) = "\" Then
+            If Mid(trimmed, i, 1) = "\" Or Mid(trimmed, i, 1) = IO.Path.DirectorySeparatorChar Then
                 Exit For
             Else
                 trimmed = Mid(trimmed, 1, Len(trimmed) - 1)
