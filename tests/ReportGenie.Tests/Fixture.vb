@@ -55,7 +55,7 @@ Public MustInherit Class Fixture
         Application.DoEvents()
     End Sub
 
-    Public Sub Dispose() Implements IDisposable.Dispose
+    Public Overridable Sub Dispose() Implements IDisposable.Dispose
         If form IsNot Nothing AndAlso Not form.IsDisposed Then Answering(Sub() form.Close())
         Application.DoEvents()
     End Sub
