@@ -184,16 +184,15 @@ Partial Class Main
         '
         Me.Name = "Main"
         Me.Text = "Report Genie"
-        Me.ClientSize = New System.Drawing.Size(900, 620)
-        Me.StatusStrip1.Name = "StatusStrip1"
         Me.statusbar.Name = "statusbar"
         Me.statusbar.Text = "Ready"
         Me.StatusStrip1.Items.Add(Me.statusbar)
         place(Me, Me.SplitContainer1, "SplitContainer1", "", 0, 0, 900, 598)
-        Me.SplitContainer1.Dock = System.Windows.Forms.DockStyle.Fill
         Me.SplitContainer1.FixedPanel = System.Windows.Forms.FixedPanel.Panel1
         Me.SplitContainer1.SplitterDistance = 130
-        Me.Controls.Add(Me.StatusStrip1)
+        Me.SplitContainer1.Dock = System.Windows.Forms.DockStyle.Fill
+        place(Me, Me.StatusStrip1, "StatusStrip1", "", 0, 598, 900, 22)
+        Me.StatusStrip1.Dock = System.Windows.Forms.DockStyle.Bottom
         place(Me.SplitContainer1.Panel1, Me.PanelLeft, "PanelLeft", "", 0, 0, 130, 598)
         Me.PanelLeft.Dock = System.Windows.Forms.DockStyle.Fill
         place(Me.PanelLeft, Me.btnReports, "btnReports", "Reports", 10, 10, 110, 30)
@@ -216,9 +215,9 @@ Partial Class Main
         'Reports: the tree with its buttons, and the connection, report and SQL tabs
         '
         place(Me.TabReportConfig, Me.SplitContainer2, "SplitContainer2", "", 0, 0, 758, 570)
-        Me.SplitContainer2.Dock = System.Windows.Forms.DockStyle.Fill
         Me.SplitContainer2.FixedPanel = System.Windows.Forms.FixedPanel.Panel1
         Me.SplitContainer2.SplitterDistance = 240
+        Me.SplitContainer2.Dock = System.Windows.Forms.DockStyle.Fill
         place(Me.SplitContainer2.Panel1, Me.TreeView1, "TreeView1", "", 0, 0, 240, 530)
         Me.TreeView1.Dock = System.Windows.Forms.DockStyle.Fill
         Me.TreeView1.HideSelection = False
@@ -347,6 +346,7 @@ Partial Class Main
         place(Me.PanelRegister, Me.Label19, "Label19", "Code:", 5, 38, 80, 20)
         place(Me.PanelRegister, Me.txtRegisterCode, "txtRegisterCode", "", 90, 35, 250, 22)
         place(Me.PanelRegister, Me.bntRegister, "bntRegister", "Register", 350, 33, 90, 26)
+        Me.ClientSize = New System.Drawing.Size(900, 620)
         Me.ResumeLayout(False)
         Me.PerformLayout()
     End Sub
