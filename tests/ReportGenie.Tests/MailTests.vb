@@ -67,16 +67,21 @@ Public Class MailTests
         Application.DoEvents()
     End Sub
 
+    ''' <summary>One message to both recipients, the subject with the date, the report's name
+    ''' and date in the text, and the report's file attached.</summary>
+    Private Sub AssertReportMessage(ByVal message As String)
+        Assert.Contains("To: a@example.com, b@example.com", message)
+        Assert.Contains("Subject: Sales report" & Now.ToString("dd-MM-yyyy"), message)
+        Assert.Contains("Sales   " & Now.ToString("dd-MM-yyyy"), message)
+        Assert.Contains("name=Sales_" & Now.ToString("dd-MM-yyyy") & ".xls", message)
+    End Sub
+
     <Fact>
     Public Sub SmtpSendsOneMessageToEveryRecipientWithTheFileAttached()
         StartSmtp()
         Open(SalesConfig())
         RunReport()
-        Dim message As String = Received.Single
-        Assert.Contains("To: a@example.com, b@example.com", message)
-        Assert.Contains("Subject: Sales report" & Now.ToString("dd-MM-yyyy"), message)
-        Assert.Contains("Sales   " & Now.ToString("dd-MM-yyyy"), message)
-        Assert.Contains("name=Sales_" & Now.ToString("dd-MM-yyyy") & ".xls", message)
+        AssertReportMessage(Received.Single)
         Assert.EndsWith(vbTab & "Success", File.ReadAllLines(LogPath).Last)
     End Sub
 
@@ -123,11 +128,7 @@ Public Class MailTests
     Public Sub ExchangeWritesOneMessageThroughMapi()
         Open(SalesConfig())
         RunReport()
-        Dim message As String = Outbox.Single
-        Assert.Contains("To: a@example.com, b@example.com", message)
-        Assert.Contains("Subject: Sales report" & Now.ToString("dd-MM-yyyy"), message)
-        Assert.Contains("Sales   " & Now.ToString("dd-MM-yyyy"), message)
-        Assert.Contains("name=Sales_" & Now.ToString("dd-MM-yyyy") & ".xls", message)
+        AssertReportMessage(Outbox.Single)
     End Sub
 
     <Fact>
