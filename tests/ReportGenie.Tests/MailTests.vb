@@ -90,7 +90,8 @@ Public Class MailTests
         StartSmtp()
         Open(SalesConfig(format:="INLINE TEXT (tab delimited)"))
         RunReport()
-        CType(reports("Sales"), reportType).format = "INLINE HTML (SMTP Only)"
+        File.WriteAllText(ConfigPath, SalesConfig(format:="INLINE HTML (SMTP Only)"))
+        form.btnReload.PerformClick()
         RunReport()
         Dim text As String = Received.Single(Function(m) m.Contains("text/plain"))
         Assert.Contains("East" & vbTab & "10" & vbTab, text)
@@ -116,8 +117,8 @@ Public Class MailTests
         RunReport()
         Assert.Contains(vbTab & "Invalid SMTP server: ab", Log)
         ReportGenie.My.MySettings.Default.Mail_Server = "127.0.0.1"
-        CType(CType(reports("Sales"), reportType).sqls("Totals"), sqlType).sql = "SELECT nothing FROM nowhere"
-        CType(CType(reports("Sales"), reportType).sqls("Notes"), sqlType).sql = "SELECT nothing FROM nowhere"
+        File.WriteAllText(ConfigPath, SalesConfig().Replace("FROM sales", "FROM nowhere"))
+        form.btnReload.PerformClick()
         Directory.Delete(ReportPath, True)
         RunReport()
         Assert.Contains(vbTab & "Email Failure: Result file has not been created.", Log)

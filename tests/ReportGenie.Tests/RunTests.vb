@@ -74,9 +74,10 @@ Public Class RunTests
     Public Sub TheOtherFormatsWriteTheirFiles()
         Dim files As New Dictionary(Of String, String) From {
             {"XML Spreadsheet", "Sales_" & Today & ".xls"}, {"TEXT (semicolon delimited)", "Sales_" & Today & ".txt"}, {"HTML Attachment", "Sales_" & Today & ".htm"}}
-        Open(SalesConfig(emails:=""))
+        Open()
         For Each format As String In files.Keys
-            CType(reports("Sales"), reportType).format = format
+            File.WriteAllText(ConfigPath, SalesConfig(format, emails:=""))
+            form.btnReload.PerformClick()
             Run("reports", "Sales")
         Next
         Dim xml As String = File.ReadAllText(Path.Combine(ReportPath, files("XML Spreadsheet")))
