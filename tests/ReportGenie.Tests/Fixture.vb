@@ -126,6 +126,13 @@ Public MustInherit Class Fixture
         Application.DoEvents()
     End Sub
 
+    ''' <summary>Clicks a report's or a statement's node, then Run.</summary>
+    Protected Sub Run(ByVal ParamArray path As String())
+        ClickNode(path)
+        form.bntRun.PerformClick()
+        Application.DoEvents()
+    End Sub
+
     ''' <summary>The texts under a tree node.</summary>
     Protected Function Children(ByVal ParamArray path As String()) As String()
         Return Node(path).Nodes.Cast(Of TreeNode).Select(Function(n) n.Text).OrderBy(Function(t) t).ToArray

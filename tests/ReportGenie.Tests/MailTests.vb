@@ -61,12 +61,6 @@ Public Class MailTests
         Return Messages(Path.Combine(work, "outbox"))
     End Function
 
-    Private Sub RunReport()
-        ClickNode("reports", "Sales")
-        form.bntRun.PerformClick()
-        Application.DoEvents()
-    End Sub
-
     ''' <summary>One message to both recipients, the subject with the date, the report's name
     ''' and date in the text, and the report's file attached.</summary>
     Private Sub AssertReportMessage(ByVal message As String)
@@ -80,7 +74,7 @@ Public Class MailTests
     Public Sub SmtpSendsOneMessageToEveryRecipientWithTheFileAttached()
         StartSmtp()
         Open(SalesConfig())
-        RunReport()
+        Run("reports", "Sales")
         AssertReportMessage(Received.Single)
         Assert.EndsWith(vbTab & "Success", File.ReadAllLines(LogPath).Last)
     End Sub
@@ -89,10 +83,10 @@ Public Class MailTests
     Public Sub SmtpInlineFormatsSendTheFileAsTheBody()
         StartSmtp()
         Open(SalesConfig(format:="INLINE TEXT (tab delimited)"))
-        RunReport()
+        Run("reports", "Sales")
         File.WriteAllText(ConfigPath, SalesConfig(format:="INLINE HTML (SMTP Only)"))
         form.btnReload.PerformClick()
-        RunReport()
+        Run("reports", "Sales")
         Dim text As String = Received.Single(Function(m) m.Contains("text/plain"))
         Assert.Contains("East" & vbTab & "10" & vbTab, text)
         Assert.DoesNotContain("filename", text)
@@ -104,7 +98,7 @@ Public Class MailTests
     Public Sub NoDataNoEmailSendsNothingWhenNoStatementHasRows()
         StartSmtp()
         Open(SalesConfig(extra:="emailOption=""no_data_no_email""").Replace("ORDER BY region", "WHERE amount > 100"))
-        RunReport()
+        Run("reports", "Sales")
         Assert.Empty(Received)
         Assert.EndsWith(vbTab & "SUCCESS: ", File.ReadAllLines(LogPath).Last)
     End Sub
@@ -114,13 +108,13 @@ Public Class MailTests
         StartSmtp()
         ReportGenie.My.MySettings.Default.Mail_Server = "ab"
         Open(SalesConfig())
-        RunReport()
+        Run("reports", "Sales")
         Assert.Contains(vbTab & "Invalid SMTP server: ab", Log)
         ReportGenie.My.MySettings.Default.Mail_Server = "127.0.0.1"
         File.WriteAllText(ConfigPath, SalesConfig().Replace("FROM sales", "FROM nowhere"))
         form.btnReload.PerformClick()
         Directory.Delete(ReportPath, True)
-        RunReport()
+        Run("reports", "Sales")
         Assert.Contains(vbTab & "Email Failure: Result file has not been created.", Log)
         Assert.Empty(Received)
     End Sub
@@ -128,14 +122,14 @@ Public Class MailTests
     <Fact>
     Public Sub ExchangeWritesOneMessageThroughMapi()
         Open(SalesConfig())
-        RunReport()
+        Run("reports", "Sales")
         AssertReportMessage(Outbox.Single)
     End Sub
 
     <Fact>
     Public Sub ExchangeLogsARecipientThatDoesNotResolveAndSendsNothing()
         Open(SalesConfig(emails:="a@example.com;nobody"))
-        RunReport()
+        Run("reports", "Sales")
         Assert.Contains(vbTab & "Email Failure: ", Log)
         Assert.Empty(Outbox)
     End Sub

@@ -24,12 +24,6 @@ Public Class RunTests
         End Using
     End Function
 
-    Private Sub Run(ByVal ParamArray path As String())
-        ClickNode(path)
-        form.bntRun.PerformClick()
-        Application.DoEvents()
-    End Sub
-
     <Fact>
     Public Sub RunOnAStatementShowsItsRowsEvenWhenNotActive()
         Open(SalesConfig().Replace("<sql name=""Totals"" connection=""Sales DB"" active=""True"">", "<sql name=""Totals"" connection=""Sales DB"" active=""False"">"))
