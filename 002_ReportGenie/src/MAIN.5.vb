@@ -96,7 +96,7 @@ Partial Public Class Main
 
                 ' Format names must match these labels exactly; any other value sends the body
                 ' with no attachment.
-                If report_format = "EXCEL" Or report_format = "TEXT (tab delimited)" Or report_format = "TEXT (semicolon delimited)" Or report_format = "HTML Attachment" Then
+                If report_format = "EXCEL" Or report_format = "XML Spreadsheet" Or report_format = "TEXT (tab delimited)" Or report_format = "TEXT (semicolon delimited)" Or report_format = "HTML Attachment" Then
                     objMsg.Attachments.Add(New System.Net.Mail.Attachment(Trim(file)))
                 ElseIf report_format = "INLINE TEXT (tab delimited)" Or report_format = "INLINE TEXT (semicolon delimited)" Then
                     objMsg.Body = GetFileContents(Trim(file))
@@ -176,7 +176,7 @@ Partial Public Class Main
 
                 ' On this path inline HTML goes out as an attachment, because only the note text
                 ' is set as the body.
-                If report_format = "EXCEL" Or report_format = "TEXT (tab delimited)" Or report_format = "TEXT (semicolon delimited)" Or report_format = "HTML Attachment" Or report_format = "INLINE HTML (SMTP Only)" Then
+                If report_format = "EXCEL" Or report_format = "XML Spreadsheet" Or report_format = "TEXT (tab delimited)" Or report_format = "TEXT (semicolon delimited)" Or report_format = "HTML Attachment" Or report_format = "INLINE HTML (SMTP Only)" Then
                     objMessages.AttachmentPathName = Trim(file)
                 ElseIf report_format = "INLINE TEXT (tab delimited)" Or report_format = "INLINE TEXT (semicolon delimited)" Then
                     objMessages.MsgNoteText = GetFileContents(Trim(file))
@@ -213,7 +213,7 @@ Partial Public Class Main
                     objOutlookMsg.Body += vbNewLine & sql.result
                 Next
 
-                If report_format = "EXCEL" Or report_format = "TEXT (tab delimited)" Or report_format = "TEXT (semicolon delimited)" Or report_format = "HTML Attachment" Then
+                If report_format = "EXCEL" Or report_format = "XML Spreadsheet" Or report_format = "TEXT (tab delimited)" Or report_format = "TEXT (semicolon delimited)" Or report_format = "HTML Attachment" Then
                     objOutlookMsg.Attachments.Add(file)
                 ElseIf report_format = "INLINE TEXT (tab delimited)" Or report_format = "INLINE TEXT (semicolon delimited)" Then
                     objOutlookMsg.Body = GetFileContents(Trim(file))
@@ -414,13 +414,8 @@ Partial Public Class Main
                 chkReportActive.Checked = report.active
                 cboReportFormat.Text = report.format
 
-                If report.appendFileName <> "" Then
-                    chkReportNameAppendDate.Checked = True
-                End If
-
-                If report.appendSubject <> "" Then
-                    chkReportSubjectAppendDate.Checked = True
-                End If
+                chkReportNameAppendDate.Checked = (report.appendFileName <> "")
+                chkReportSubjectAppendDate.Checked = (report.appendSubject <> "")
 
                 bntRun.Enabled = True
 

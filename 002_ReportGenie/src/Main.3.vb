@@ -458,7 +458,7 @@ err_trap:
         For j = 1 To xlWb.Sheets.Count
             If CType(xlWb.Sheets(j), Excel.Worksheet).Name = Mid(name, 1, 32) Then
                 sheet_exists = True
-                Exit Function
+                Exit For
             End If
         Next j
 

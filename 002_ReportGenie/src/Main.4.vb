@@ -350,6 +350,7 @@ ErrHandle:
         End If
         registered = True
         PanelRegister.Visible = False
+        txtRegister.Text = ""
         If registered = False Then
             txtRegister.Text = "Thank you for using Report Genie. The trial version allows full use of this software for 15 days after the first usage. To continue usage after its expiration, you need to get a license. Both licenses and online documentation could be obtained from the web site." + vbCrLf + vbCrLf
         End If

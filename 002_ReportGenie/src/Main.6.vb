@@ -452,6 +452,9 @@ Partial Public Class Main
                     oSmtp.UseDefaultCredentials = True
                 End If
                 oSmtp.Send(oMessage)
+                ' Closes the log file that the attachment holds open, so the next report run can
+                ' write to the log (Mono's MailMessage.Dispose leaves its attachments open).
+                oMessage.Attachments.Dispose()
 
                 MsgBox("Test email sent")
 

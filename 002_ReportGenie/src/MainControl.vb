@@ -204,8 +204,8 @@ Partial Public Class Main
         myreport.subject = txtReportSubject.Text
         myreport.format = cboReportFormat.Text
         ' The suffix pattern is two-digit day, two-digit month and four-digit year.
-        If chkReportNameAppendDate.Checked Then myreport.appendFileName = "dd-MM-yyyy"
-        If chkReportSubjectAppendDate.Checked Then myreport.appendSubject = "dd-MM-yyyy"
+        myreport.appendFileName = If(chkReportNameAppendDate.Checked, "dd-MM-yyyy", "")
+        myreport.appendSubject = If(chkReportSubjectAppendDate.Checked, "dd-MM-yyyy", "")
         ' With two reports already present, a new report "Sales" gets "report 3,Sales", which is
         ' its tree node key.
         myreport.ID = "report " + CStr(reports.Count + 1) + "," + myreport.name
@@ -219,8 +219,8 @@ Partial Public Class Main
           myreport.active = chkReportActive.Checked.ToString
           myreport.subject = txtReportSubject.Text
           myreport.format = cboReportFormat.Text
-          If chkReportNameAppendDate.Checked Then myreport.appendFileName = "dd-MM-yyyy"
-          If chkReportSubjectAppendDate.Checked Then myreport.appendSubject = "dd-MM-yyyy"
+          myreport.appendFileName = If(chkReportNameAppendDate.Checked, "dd-MM-yyyy", "")
+          myreport.appendSubject = If(chkReportSubjectAppendDate.Checked, "dd-MM-yyyy", "")
           myreport.ID = "report " + CStr(reports.Count + 1) + "," + myreport.name
           ' Remove comes before Add so an unchanged name does not hit the duplicate-key error.
           reports.Remove(currentNode.Text)

@@ -1,6 +1,7 @@
 ''' <summary>
 ''' Gives every control of a form a TabIndex in reading order: in each container, across a row
-''' first (by Left), then down to the next row (by Top).
+''' first (by Left), then down to the next row (by Top). Controls whose tops are at most 5 pixels
+''' apart, such as a label, its box and the buttons beside it, stand in one row.
 ''' </summary>
 Public Class TabOrderManager
 
@@ -23,7 +24,7 @@ Public Class TabOrderManager
         For Each child As Control In parent.Controls
             children.Add(child)
         Next
-        children.Sort(Function(a, b) If(a.Top <> b.Top, a.Top.CompareTo(b.Top), a.Left.CompareTo(b.Left)))
+        children.Sort(Function(a, b) If(Math.Abs(a.Top - b.Top) > 5, a.Top.CompareTo(b.Top), a.Left.CompareTo(b.Left)))
         For i As Integer = 0 To children.Count - 1
             children(i).TabIndex = i
             setOrder(children(i))

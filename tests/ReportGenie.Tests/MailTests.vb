@@ -147,4 +147,23 @@ Public Class MailTests
         Assert.Contains("To: someone@example.com", Outbox.Single)
         Assert.StartsWith("Your email setting is not correct, ", Answering(Sub() form.BtnTestEmail.PerformClick(), "=").Last)
     End Sub
+
+    <Fact>
+    Public Sub ExchangeAttachesAnXmlSpreadsheetReport()
+        Open(SalesConfig(format:="XML Spreadsheet"))
+        Run("reports", "Sales")
+        Assert.Contains("name=Sales_" & Now.ToString("dd-MM-yyyy") & ".xls", Outbox.Single)
+    End Sub
+
+    <Fact>
+    Public Sub ATestEmailLeavesTheLogFreeForTheNextReportRun()
+        StartSmtp()
+        Open(SalesConfig(emails:=""))
+        Show(form.TabOption)
+        Answering(Sub() form.BtnTestEmail.PerformClick(), "=someone@example.com")
+        form.btnReports.PerformClick()
+        Run("reports", "Sales")
+        Assert.Contains(vbTab & "Report Start:", Log)
+        Assert.True(File.Exists(Path.Combine(ReportPath, "Sales_" & Now.ToString("dd-MM-yyyy") & ".xls")))
+    End Sub
 End Class

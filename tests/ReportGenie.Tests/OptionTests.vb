@@ -153,4 +153,22 @@ Public Class OptionTests
         form.btnReports.PerformClick()
         Assert.Same(form.TabReportConfig, form.Tab.SelectedTab)
     End Sub
+
+    <Fact>
+    Public Sub TheHelpTextStandsOnceAfterTheOptionsAreSaved()
+        Open()
+        Dim atStart As String = form.txtRegister.Text
+        Show(form.TabOption)
+        form.bntSaveOption.PerformClick()
+        form.bntSaveCancelOption.PerformClick()
+        Assert.Equal(atStart, form.txtRegister.Text)
+        Assert.Single(Split(form.txtRegister.Text, "It does only one thing.").Skip(1))
+    End Sub
+
+    <Fact>
+    Public Sub TabGoesAlongARowFromTheBoxToItsButtons()
+        Open()
+        Assert.Same(form.bntBrowseLog, form.GetNextControl(form.txtLogPath, True))
+        Assert.Same(form.bntRegister, form.GetNextControl(form.txtRegisterCode, True))
+    End Sub
 End Class

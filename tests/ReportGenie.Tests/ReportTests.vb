@@ -128,4 +128,19 @@ Public Class ReportTests
         Assert.Equal(3, form.DataGridView1.RowCount)
         Assert.Equal("North", form.DataGridView1(0, 1).Value)
     End Sub
+
+    <Fact>
+    Public Sub UntickingTheFileNameDateSavesAndRunsTheReportWithoutIt()
+        Open(SalesConfig(emails:="").Replace("</reports>", "<report name=""Weekly"" format=""EXCEL"" active=""True"" appendFileName=""dd-MM-yyyy"" appendSubject=""dd-MM-yyyy"" /></reports>"))
+        ClickNode("reports", "Sales")
+        form.chkReportNameAppendDate.Checked = False
+        Answering(Sub() form.btnSaveReport.PerformClick())
+        Assert.Contains("appendFileName="""" appendSubject=""dd-MM-yyyy""", File.ReadAllText(ConfigPath))
+        ClickNode("reports", "Weekly")
+        ClickNode("reports", "Sales")
+        Assert.False(form.chkReportNameAppendDate.Checked)
+        Assert.True(form.chkReportSubjectAppendDate.Checked)
+        form.bntRun.PerformClick()
+        Assert.True(File.Exists(Path.Combine(ReportPath, "Sales.xls")))
+    End Sub
 End Class

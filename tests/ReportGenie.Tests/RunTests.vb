@@ -95,4 +95,11 @@ Public Class RunTests
         Answering(Sub() form.btnExport.PerformClick(), "=" & Path.Combine(work, "manual.xls"))
         Assert.Equal({"region|amount", "East|10", "North|20", "West|30"}, Sheets(Path.Combine(work, "manual.xls"))("Mannual Export"))
     End Sub
+
+    <Fact>
+    Public Sub AStatementNamedLikeASheetOfTheWorkbookGetsASheetOfItsOwn()
+        Open(SalesConfig(emails:="").Replace("<sql name=""Totals""", "<sql name=""Sheet1"""))
+        Run("reports", "Sales")
+        Assert.Equal({"region|amount", "East|10", "North|20", "West|30"}, Sheets(Path.Combine(ReportPath, "Sales_" & Today & ".xls"))("Sheet1_1"))
+    End Sub
 End Class
