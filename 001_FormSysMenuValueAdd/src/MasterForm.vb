@@ -52,7 +52,7 @@ Public Class MasterForm
 
         oTrayIcon.ContextMenu = mnuPopup
 
-
+        MyBase.OnLoad(e)
     End Sub
 
     Private Sub TakeScreenshot()
@@ -76,8 +76,9 @@ Public Class MasterForm
             strFileName = Path.Combine(strPath, "screenshot " & I & ".bmp")
         Loop
 
-        b.Save(strFileName)
+        b.Save(strFileName, ImageFormat.Bmp)
 
+        b.Dispose()
         b = Nothing
 
     End Sub
@@ -725,9 +726,9 @@ Public Class MasterForm
 
         Private Declare Function DeleteDC Lib "GDI32" (ByVal hDC As Integer) As Integer
 
-        Private Declare Function GetWindowDC Lib "user32" (ByVal hwnd As Long) As Integer
+        Private Declare Function GetWindowDC Lib "user32" (ByVal hwnd As Integer) As Integer
 
-        Private Declare Function ReleaseDC Lib "user32" (ByVal hwnd As Long, ByVal hdc As Long) As Long
+        Private Declare Function ReleaseDC Lib "user32" (ByVal hwnd As Integer, ByVal hdc As Integer) As Integer
 
         Private Declare Function GetDeviceCaps Lib "gdi32" (ByVal hdc As Integer, ByVal nIndex As Integer) As Integer
 
@@ -753,7 +754,7 @@ Public Class MasterForm
 
         Private Declare Function GetForegroundWindow Lib "user32" () As Integer
 
-        Private Declare Function IsWindow Lib "user32" (ByVal hwnd As Integer) As Long
+        Private Declare Function IsWindow Lib "user32" (ByVal hwnd As Integer) As Integer
 
         Private Declare Function GetWindowRect Lib "user32.dll" (ByVal hWnd As Int32, ByRef lpRect As RECT) As Int32
 

@@ -24,7 +24,7 @@ Public NotInheritable Class About
         Me.Text = String.Format("About {0}", ApplicationTitle)
         ' Initialize all of the text displayed on the About Box.
         Me.LblProduct.Text = "Product: " + My.Application.Info.ProductName
-        Me.lblVersion.Text = "Version: " + String.Format("Version {0}", My.Application.Info.Version.ToString)
+        Me.lblVersion.Text = "Version: " + My.Application.Info.Version.ToString
         Me.lblCopyRight.Text = "Copyright: FenbeNo "
         ' The licence is one HTML string joined with & and line continuations. Attributes inside
         ' use single quotes so the VB double quotes need no escaping. Setting DocumentText loads

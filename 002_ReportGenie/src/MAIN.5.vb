@@ -122,7 +122,15 @@ Partial Public Class Main
                     objSmtp.UseDefaultCredentials = True
                 End If
 
-                objSmtp.Send(objMsg)
+                Try
+                    objSmtp.Send(objMsg)
+                Finally
+                    ' Releases the attached report file (Mono's MailMessage.Dispose leaves its
+                    ' attachments open).
+                    objMsg.Attachments.Dispose()
+                    objMsg.Dispose()
+                    objSmtp.Dispose()
+                End Try
 
             Case "exchange"
                 Dim objSession As MSMAPI.MAPISession = New MSMAPI.MAPISession
@@ -140,50 +148,53 @@ Partial Public Class Main
                 End If
 
                 objMessages.SessionID = objSession.SessionID
-                objMessages.Compose()
+                Try
+                    objMessages.Compose()
 
-                StatusStrip1.Text = "send email for report " & report.name
+                    StatusStrip1.Text = "send email for report " & report.name
 
-                If report.appendSubject = "" Then
-                    objMessages.MsgSubject = report.subject
-                Else
-                    objMessages.MsgSubject = report.subject & Format(Now(), report.appendSubject)
-                End If
-
-                If report_result Then
-                    objMessages.MsgNoteText = report.name & "   " & Format(Now(), "dd-MM-yyyy")
-                Else
-                    objMessages.MsgNoteText = "Database error, unable to access data"
-                End If
-
-                For Each sql In report.sqls.Values
-                    objMessages.MsgNoteText += vbNewLine & sql.result
-                Next
-
-                Dim x As Integer
-                For x = 0 To UBound(arrRecipients)
-                    If Trim(arrRecipients(x)).Length > 3 Then
-                        ' Setting the index to the current count adds a new recipient slot instead
-                        ' of overwriting the previous one.
-                        objMessages.RecipIndex = objMessages.RecipCount
-                        objMessages.RecipType = 1
-                        objMessages.RecipDisplayName = arrRecipients(x)
-                        ' An address that cannot be resolved throws here, and the message is not
-                        ' sent.
-                        objMessages.ResolveName()
+                    If report.appendSubject = "" Then
+                        objMessages.MsgSubject = report.subject
+                    Else
+                        objMessages.MsgSubject = report.subject & Format(Now(), report.appendSubject)
                     End If
-                Next
 
-                ' On this path inline HTML goes out as an attachment, because only the note text
-                ' is set as the body.
-                If report_format = "EXCEL" Or report_format = "XML Spreadsheet" Or report_format = "TEXT (tab delimited)" Or report_format = "TEXT (semicolon delimited)" Or report_format = "HTML Attachment" Or report_format = "INLINE HTML (SMTP Only)" Then
-                    objMessages.AttachmentPathName = Trim(file)
-                ElseIf report_format = "INLINE TEXT (tab delimited)" Or report_format = "INLINE TEXT (semicolon delimited)" Then
-                    objMessages.MsgNoteText = GetFileContents(Trim(file))
-                End If
+                    If report_result Then
+                        objMessages.MsgNoteText = report.name & "   " & Format(Now(), "dd-MM-yyyy")
+                    Else
+                        objMessages.MsgNoteText = "Database error, unable to access data"
+                    End If
 
-                objMessages.Send()
-                objSession.SignOff()
+                    For Each sql In report.sqls.Values
+                        objMessages.MsgNoteText += vbNewLine & sql.result
+                    Next
+
+                    Dim x As Integer
+                    For x = 0 To UBound(arrRecipients)
+                        If Trim(arrRecipients(x)).Length > 3 Then
+                            ' Setting the index to the current count adds a new recipient slot instead
+                            ' of overwriting the previous one.
+                            objMessages.RecipIndex = objMessages.RecipCount
+                            objMessages.RecipType = 1
+                            objMessages.RecipDisplayName = arrRecipients(x)
+                            ' An address that cannot be resolved throws here, and the message is not
+                            ' sent.
+                            objMessages.ResolveName()
+                        End If
+                    Next
+
+                    ' On this path inline HTML goes out as an attachment, because only the note text
+                    ' is set as the body.
+                    If report_format = "EXCEL" Or report_format = "XML Spreadsheet" Or report_format = "TEXT (tab delimited)" Or report_format = "TEXT (semicolon delimited)" Or report_format = "HTML Attachment" Or report_format = "INLINE HTML (SMTP Only)" Then
+                        objMessages.AttachmentPathName = Trim(file)
+                    ElseIf report_format = "INLINE TEXT (tab delimited)" Or report_format = "INLINE TEXT (semicolon delimited)" Then
+                        objMessages.MsgNoteText = GetFileContents(Trim(file))
+                    End If
+
+                    objMessages.Send()
+                Finally
+                    objSession.SignOff()
+                End Try
 
             Case "outlook"
                 Dim objOutlook As New Outlook.Application

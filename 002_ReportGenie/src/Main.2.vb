@@ -35,8 +35,8 @@ Partial Public Class Main
                     Dim downloadFilePath As String = appFile.Split("="c)(1)
                     Dim windowsFolder As String = Environment.GetFolderPath(Environment.SpecialFolder.System)
                     ' msiexec is taken from the Windows system folder, and "/i" installs the
-                    ' downloaded package.
-                    Dim procStartInfo As New ProcessStartInfo(windowsFolder & "\msiexec.exe", "/i " & downloadFilePath)
+                    ' downloaded package, whose path is quoted so that one with spaces stays whole.
+                    Dim procStartInfo As New ProcessStartInfo(windowsFolder & "\msiexec.exe", "/i """ & downloadFilePath & """")
                     ' Process.Start returns without waiting, so the installer keeps running while
                     ' this program quits.
                     Process.Start(procStartInfo)

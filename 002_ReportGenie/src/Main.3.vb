@@ -40,6 +40,7 @@ Partial Public Class Main
         'Add our menu to our NotifyIcon
         oTrayIcon.ContextMenu = mnuPopup
 
+        MyBase.OnLoad(e)
     End Sub
 
     ''' <summary>
@@ -59,9 +60,10 @@ Partial Public Class Main
             iCount = iCount + 1
         Loop
 
-        oScreenGrab.Save(Path.Combine(sPath, "screenshot " & iCount.ToString & ".bmp"))
+        oScreenGrab.Save(Path.Combine(sPath, "screenshot " & iCount.ToString & ".bmp"), Imaging.ImageFormat.Bmp)
 
         'Release the object
+        oScreenGrab.Dispose()
         oScreenGrab = Nothing
 
     End Sub
@@ -184,6 +186,8 @@ Partial Public Class Main
                     sql.withData = False
                     sql.result = "Database error:" & Err.Description
                     runSQL = False
+                Finally
+                    If OdbcConn IsNot Nothing Then OdbcConn.Close()
                 End Try
             Else
 
@@ -456,16 +460,16 @@ err_trap:
 
         sheet_exists = False
         For j = 1 To xlWb.Sheets.Count
-            If CType(xlWb.Sheets(j), Excel.Worksheet).Name = Mid(name, 1, 32) Then
+            If CType(xlWb.Sheets(j), Excel.Worksheet).Name = Mid(name, 1, 31) Then
                 sheet_exists = True
                 Exit For
             End If
         Next j
 
         If sheet_exists = False Then
-            xlSheet.Name = Mid(name, 1, 32)
+            xlSheet.Name = Mid(name, 1, 31)
         Else
-            xlSheet.Name = Mid(name, 1, 30) & "_1"
+            xlSheet.Name = Mid(name, 1, 29) & "_1"
         End If
 
         ' A cell that fails to write is skipped so the rest of the data still exports.

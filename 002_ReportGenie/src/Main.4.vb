@@ -81,12 +81,13 @@ Partial Public Class Main
         On Error Resume Next
         Dim w_file As StreamWriter = New StreamWriter(filename, False)
         w_file.WriteLine(filecontent)
-        ' The worksheet name is at most the first 32 characters of name.
-        w_file.WriteLine("<Worksheet ss:Name='" + Mid(name, 1, 32) + "'><Table>")
+        ' The worksheet name is at most the first 31 characters of name. Names and values are
+        ' escaped, so an ampersand, less-than sign or quote stays text.
+        w_file.WriteLine("<Worksheet ss:Name='" + Net.WebUtility.HtmlEncode(Mid(name, 1, 31)) + "'><Table>")
         'Create header for spreadsheet
         w_file.WriteLine("<Row>")
         For itemtoSkip = 0 To DataGridView1.Columns.Count - 1
-            w_file.WriteLine("<Cell><Data ss:Type='String'>" + DataGridView1.Columns(itemtoSkip).Name + "</Data></Cell>")
+            w_file.WriteLine("<Cell><Data ss:Type='String'>" + Net.WebUtility.HtmlEncode(DataGridView1.Columns(itemtoSkip).Name) + "</Data></Cell>")
         Next
         w_file.WriteLine("</Row>")
         ' Output data for each line
@@ -101,7 +102,7 @@ Partial Public Class Main
                 If DataGridView1(itemtoSkip, icount - 1).Value Is DBNull.Value Then
                     w_file.WriteLine("<Cell><Data ss:Type='String'></Data></Cell>")
                 Else
-                    w_file.WriteLine("<Cell><Data ss:Type='String'>" + takeOutChar(CStr(DataGridView1(itemtoSkip, icount - 1).Value), CStr(Chr(10)), "") + "</Data></Cell>")
+                    w_file.WriteLine("<Cell><Data ss:Type='String'>" + Net.WebUtility.HtmlEncode(takeOutChar(CStr(DataGridView1(itemtoSkip, icount - 1).Value), CStr(Chr(10)), "")) + "</Data></Cell>")
                 End If
             Next
             w_file.WriteLine("</Row>")
@@ -220,7 +221,7 @@ ErrHandle:
     Private Function ExportToHTML(ByVal filename As String, ByVal name As String, ByVal overwrite As Boolean, ByVal report_name As String) As Boolean
         On Error GoTo ErrHandle
         If Len(filename) = 0 Then
-            SaveFileDialog1.Filter = "HTML File|*.html, htm"
+            SaveFileDialog1.Filter = "HTML File|*.html;*.htm"
             SaveFileDialog1.FileName = ""
             SaveFileDialog1.ShowDialog()
             filename = SaveFileDialog1.FileName
@@ -258,11 +259,11 @@ ErrHandle:
         ' Opened in append mode, and each call writes a <br> and a standalone table with no html
         ' or body element, so several reports stack in one file.
         Dim w_file As StreamWriter = New StreamWriter(filename, True)
-        w_file.Write("<br><table border='1'><tr><td colspan='2'>" + name + "</td></tr><tr>")
+        w_file.Write("<br><table border='1'><tr><td colspan='2'>" + Net.WebUtility.HtmlEncode(name) + "</td></tr><tr>")
         For itemtoSkip = 0 To DataGridView1.Columns.Count - 1
-            w_file.Write("<td>" + DataGridView1.Columns(itemtoSkip).Name + "</td>")
+            w_file.Write("<td>" + Net.WebUtility.HtmlEncode(DataGridView1.Columns(itemtoSkip).Name) + "</td>")
         Next
-        w_file.Write("</tr><tr>")
+        w_file.Write("</tr>")
         w_file.WriteLine()
         Dim icount As Integer
         For icount = 1 To DataGridView1.RowCount
@@ -273,7 +274,7 @@ ErrHandle:
                     ' &nbsp; keeps an empty cell drawn with its border.
                     w_file.Write("<td>&nbsp;</td>")
                 Else
-                    w_file.Write("<td>" + takeOutChar(CStr(DataGridView1(itemtoSkip, icount - 1).Value), CStr(Chr(10)), "") + "</td>")
+                    w_file.Write("<td>" + Net.WebUtility.HtmlEncode(takeOutChar(CStr(DataGridView1(itemtoSkip, icount - 1).Value), CStr(Chr(10)), "")) + "</td>")
                 End If
             Next
             w_file.Write("</tr>")

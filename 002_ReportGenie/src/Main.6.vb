@@ -48,6 +48,10 @@ Partial Public Class Main
             Else
                 If connections(currentNode.Text) Is Nothing Then
                 Else
+                    If txtConnName.Text <> currentNode.Text AndAlso connections(txtConnName.Text) IsNot Nothing Then
+                        MsgBox("The name is already used. please choose another name")
+                        Exit Sub
+                    End If
                     ConnName = currentNode.Text
                     newc.name = txtConnName.Text
                     newc.str = txtConnStr.Text
@@ -85,8 +89,8 @@ Partial Public Class Main
                 End If
             End If
         Catch ex As Exception
-
-
+            MsgBox("Connection Error: " & ex.Message)
+            Exit Sub
         Finally
             displaytree(TreeView1)
             reloadCbo()
@@ -105,8 +109,8 @@ Partial Public Class Main
         FileClose()
 
 
-        ' This is reached after a caught exception but not after an Exit Sub, so the config is
-        ' saved only when validation passed.
+        ' This is not reached after an Exit Sub or a caught exception, so the config is saved only
+        ' when the connection was saved.
         saveConfigFile(My.Settings.configPath)
 
     End Sub
@@ -146,6 +150,8 @@ Partial Public Class Main
         Catch ex As Exception
             MsgBox("SQL Error: " & ex.Message)
         Finally
+            If OdbcConn IsNot Nothing Then OdbcConn.Close()
+            If OledbConn IsNot Nothing Then OledbConn.Close()
             System.Windows.Forms.Cursor.Current = System.Windows.Forms.Cursors.Default
         End Try
 
@@ -397,7 +403,7 @@ Partial Public Class Main
             ' once.
             File.Create(My.Settings.logPath).Close()
         Catch ex As Exception
-
+            MsgBox("The log could not be cleared: " & ex.Message)
         Finally
             ' FileClose closes all files opened through the VB file functions.
             FileClose()
@@ -451,10 +457,16 @@ Partial Public Class Main
 
                     oSmtp.UseDefaultCredentials = True
                 End If
-                oSmtp.Send(oMessage)
-                ' Closes the log file that the attachment holds open, so the next report run can
-                ' write to the log (Mono's MailMessage.Dispose leaves its attachments open).
-                oMessage.Attachments.Dispose()
+                Try
+                    oSmtp.Send(oMessage)
+                Finally
+                    ' Closes the log file that the attachment holds open, sent or not, so the next
+                    ' report run can write to the log (Mono's MailMessage.Dispose leaves its
+                    ' attachments open).
+                    oMessage.Attachments.Dispose()
+                    oMessage.Dispose()
+                    oSmtp.Dispose()
+                End Try
 
                 MsgBox("Test email sent")
 
@@ -475,19 +487,22 @@ Partial Public Class Main
                     MAPISession.SignOn()
                 End If
                 MAPIMessage.SessionID = MAPISession.SessionID
-                MAPIMessage.Compose()
-                MAPIMessage.MsgSubject = "Test"
-                MAPIMessage.MsgNoteText = "Test email"
-                ' Setting the index to the current count appends a new recipient.
-                MAPIMessage.RecipIndex = MAPIMessage.RecipCount
-                MAPIMessage.RecipType = 1
+                Try
+                    MAPIMessage.Compose()
+                    MAPIMessage.MsgSubject = "Test"
+                    MAPIMessage.MsgNoteText = "Test email"
+                    ' Setting the index to the current count appends a new recipient.
+                    MAPIMessage.RecipIndex = MAPIMessage.RecipCount
+                    MAPIMessage.RecipType = 1
 
-                MAPIMessage.RecipDisplayName = Mail_To
-                ' Resolves the typed address against the address book before sending.
-                MAPIMessage.ResolveName()
-                MAPIMessage.AttachmentPathName = Trim(Report1)
-                MAPIMessage.Send()
-                MAPISession.SignOff()
+                    MAPIMessage.RecipDisplayName = Mail_To
+                    ' Resolves the typed address against the address book before sending.
+                    MAPIMessage.ResolveName()
+                    MAPIMessage.AttachmentPathName = Trim(Report1)
+                    MAPIMessage.Send()
+                Finally
+                    MAPISession.SignOff()
+                End Try
                 MsgBox("Test email sent")
             End If
         Catch ex As Exception

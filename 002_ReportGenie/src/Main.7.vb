@@ -41,10 +41,10 @@ Partial Public Class Main
         Private Declare Function DeleteDC Lib "GDI32" (ByVal hDC As Integer) As Integer
 
         ''--- Used to get back a DC for an hWnd in GrabWindow:
-        Private Declare Function GetWindowDC Lib "user32" (ByVal hWnd As Long) As Integer ' GetWindowDC takes a long datatype
+        Private Declare Function GetWindowDC Lib "user32" (ByVal hWnd As Integer) As Integer
 
         ''--- Used only when the DC is not needed again:
-        Private Declare Function ReleaseDC Lib "user32" (ByVal hWnd As Long, ByVal hDC As Long) As Long ' ReleaseDC takes two long datatypes
+        Private Declare Function ReleaseDC Lib "user32" (ByVal hWnd As Integer, ByVal hDC As Integer) As Integer
 
         ''--- Used to find screen resolution:
         Private Declare Function GetDeviceCaps Lib "gdi32" (ByVal hDC As Integer, ByVal nIndex As Integer) As Integer
@@ -59,7 +59,7 @@ Partial Public Class Main
         Private Declare Function GetForegroundWindow Lib "user32" () As Integer
 
         ''/ Makes sure the window hasn't been closed since GetForegroundWindow():
-        Private Declare Function IsWindow Lib "user32" (ByVal hWnd As Integer) As Long
+        Private Declare Function IsWindow Lib "user32" (ByVal hWnd As Integer) As Integer
 
         Private Declare Function GetWindowRect Lib "user32.dll" (ByVal hWnd As Int32, ByRef lpRect As RECT) As Int32
 

@@ -31,7 +31,7 @@ Partial Public Class Main
         Exit For
       End If
     Next
-    If Found = False Then End
+    If Found = False Then Exit Sub
     Items = Folder.Items
     For Each Item In Items
       If Item.Name = "Add Scheduled Task" Then
@@ -58,7 +58,7 @@ Partial Public Class Main
       MsgBox("The SQL statement is too short")
       Exit Sub
     End If
-    If keyword(txtSQLsql.Text) Then
+    If keyword(txtSQLName.Text) Then
       MsgBox("The name entered is reserved, please choose another name")
       Exit Sub
     End If
@@ -80,7 +80,11 @@ Partial Public Class Main
         mysql.ID = "sql " & reports(cboSQLReport.Text).sqls.count & "," & cboSQLReport.Text & "," & mysql.name
         reports(cboSQLReport.Text).sqls.add(mysql.name, mysql)
       Else
-        If reports(cboSQLReport.Text).sqls(currentNode.Text) IsNot Nothing Then
+        If reports(cboSQLReport.Text).sqls IsNot Nothing AndAlso reports(cboSQLReport.Text).sqls(currentNode.Text) IsNot Nothing Then
+          If txtSQLName.Text <> currentNode.Text AndAlso reports(cboSQLReport.Text).sqls(txtSQLName.Text) IsNot Nothing Then
+            MsgBox("The name is already used. please choose another name")
+            Exit Sub
+          End If
           mysql.name = txtSQLName.Text
           mysql.connection = cboSQLConnection.Text
           mysql.sql = txtSQLsql.Text
@@ -88,7 +92,7 @@ Partial Public Class Main
 
           mysql.ID = "sql " & (reports(cboSQLReport.Text).sqls.count + 1) & "," & cboSQLReport.Text & "," & mysql.name
           ' Removing first lets a query keep its name without Add throwing on a duplicate key. A
-          ' name taken by another query still throws, and the Catch swallows it.
+          ' name taken by another query was refused above.
           reports(cboSQLReport.Text).sqls.remove(currentNode.Text)
           reports(cboSQLReport.Text).sqls.add(mysql.name, mysql)
         Else
@@ -213,6 +217,11 @@ Partial Public Class Main
       Else
         If reports(currentNode.Text) IsNot Nothing Then
           oldname = currentNode.Text
+          ' Checked before the report is changed, since myreport is the stored report itself.
+          If Mid(txtReportName.Text, 1, 30) <> oldname AndAlso reports(Mid(txtReportName.Text, 1, 30)) IsNot Nothing Then
+            MsgBox("The name is already used. please choose another name")
+            Exit Sub
+          End If
           myreport = reports(currentNode.Text)
           myreport.name = (Mid(txtReportName.Text, 1, 30))
           myreport.emails = txtReportEmail.Text

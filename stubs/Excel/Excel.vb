@@ -113,6 +113,8 @@ Public Class Worksheet
             Return sheet.SheetName
         End Get
         Set(ByVal value As String)
+            ' Excel refuses a name of over 31 characters, where NPOI would cut it.
+            If value.Length > 31 Then Throw New ArgumentException("A sheet name has at most 31 characters: " & value)
             book.SetSheetName(book.GetSheetIndex(sheet), value)
         End Set
     End Property

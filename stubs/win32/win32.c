@@ -144,12 +144,12 @@ static int attributes(long window, XWindowAttributes *a) {
     return ok;
 }
 
-long IsWindow(int hwnd) {
+int IsWindow(int hwnd) {
     XWindowAttributes a;
     return attributes(hwnd, &a) ? 1 : 0;
 }
 
-int GetWindowDC(long hwnd) {
+int GetWindowDC(int hwnd) {
     XWindowAttributes a;
     if (!attributes(hwnd, &a)) return 0;
     int h = new_obj(WINDC);
@@ -157,7 +157,7 @@ int GetWindowDC(long hwnd) {
     return h;
 }
 
-long ReleaseDC(long hwnd, long hdc) {
+int ReleaseDC(int hwnd, int hdc) {
     Obj *dc = get(hdc, WINDC);
     if (!dc || dc->window != hwnd) return 0;
     dc->kind = FREE;

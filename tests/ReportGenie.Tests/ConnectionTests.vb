@@ -31,7 +31,7 @@ Public Class ConnectionTests
 
     <Fact>
     Public Sub ConnectionMistakesShowTheirMessagesAndSaveNothing()
-        Open(SalesConfig())
+        Open(SalesConfig().Replace("</connections>", "<connection name=""Spare"" driver=""ODBC"" encrypted=""False"">Driver={SQLite3};Database=spare.db</connection></connections>"))
         Dim before As String = File.ReadAllText(ConfigPath)
         Dim invalid As String = "The name or subject is either too short or contains invalid character.Double and single quotes are not supported are not supported."
         For Each mistake As String() In {
@@ -42,7 +42,10 @@ Public Class ConnectionTests
             NewConnection(mistake(0), mistake(1))
             Assert.Equal({mistake(2)}, Answering(Sub() form.bntSaveConn.PerformClick()))
         Next
-        Assert.Equal(1, connections.Count)
+        ClickNode("connections", "Spare")
+        form.txtConnName.Text = "Sales DB"
+        Assert.Equal({"The name is already used. please choose another name"}, Answering(Sub() form.bntSaveConn.PerformClick()))
+        Assert.Equal({"Sales DB", "Spare"}, Children("connections"))
         Assert.Equal(before, File.ReadAllText(ConfigPath))
     End Sub
 

@@ -161,6 +161,10 @@ Public Class MailTests
         Open(SalesConfig(emails:=""))
         Show(form.TabOption)
         Answering(Sub() form.BtnTestEmail.PerformClick(), "=someone@example.com")
+        ' and one that fails, its server gone
+        smtpd.Kill()
+        smtpd.WaitForExit()
+        Assert.StartsWith("Your email setting is not correct, ", Answering(Sub() form.BtnTestEmail.PerformClick(), "=someone@example.com").Last)
         form.btnReports.PerformClick()
         Run("reports", "Sales")
         Assert.Contains(vbTab & "Report Start:", Log)

@@ -110,7 +110,7 @@ Public Class OptionTests
     Public Sub AboutShowsTheProgramsTitleProductVersionAndCopyright()
         Open()
         Dim said As List(Of String) = Answering(Sub() form.btnAbout.PerformClick(), "Close")
-        Assert.Equal({"About ReportGenie", "Copyright: FenbeNo ", "Version: Version 1.0.0.0", "Product: ReportGenie"}, said.Single.Split({" | "}, StringSplitOptions.None))
+        Assert.Equal({"About ReportGenie", "Copyright: FenbeNo ", "Version: 1.0.0.0", "Product: ReportGenie"}, said.Single.Split({" | "}, StringSplitOptions.None))
         Assert.False(ReportGenie.My.MyProject.Forms.About.Visible)
     End Sub
 

@@ -91,10 +91,31 @@ Public Class ReportTests
 
     <Fact>
     Public Sub TheFirstSQLOfAReportWithoutStatementsIsSaved()
-        Open(SalesConfig().Replace("</reports>", "<report name=""Empty"" format=""EXCEL"" active=""True"" /></reports>"))
+        Open(SalesConfig().Replace("</reports>", "<report name=""Empty"" format=""EXCEL"" active=""True"" /><report name=""Spare"" format=""EXCEL"" active=""True"" /></reports>"))
         NewSQL("Count", "Sales DB", "Empty", "SELECT COUNT(*) AS n FROM sales")
         Assert.Empty(Answering(Sub() form.bntSaveSQL.PerformClick()))
         Assert.Equal({"Count"}, Children("reports", "Empty"))
+        ' A statement shown from another report and saved under one without statements.
+        ClickNode("reports", "Sales", "Totals")
+        form.cboSQLReport.Text = "Spare"
+        Assert.Empty(Answering(Sub() form.bntSaveSQL.PerformClick()))
+        Assert.Equal({"Totals"}, Children("reports", "Spare"))
+    End Sub
+
+    <Fact>
+    Public Sub RenamingOntoATakenNameIsRefusedAndLosesNothing()
+        Open(SalesConfig().Replace("</reports>", "<report name=""Weekly"" format=""EXCEL"" active=""True"" /></reports>"))
+        Dim before As String = File.ReadAllText(ConfigPath)
+        ClickNode("reports", "Weekly")
+        form.txtReportName.Text = "Sales"
+        Assert.Equal({"The name is already used. please choose another name"}, Answering(Sub() form.btnSaveReport.PerformClick()))
+        ClickNode("reports", "Sales", "Totals")
+        form.txtSQLName.Text = "Notes"
+        Assert.Equal({"The name is already used. please choose another name"}, Answering(Sub() form.bntSaveSQL.PerformClick()))
+        Assert.Equal({"Sales", "Weekly"}, Children("reports"))
+        Assert.Equal({"Notes", "Totals"}, Children("reports", "Sales"))
+        Assert.Equal("Weekly", CType(reports("Weekly"), reportType).name)
+        Assert.Equal(before, File.ReadAllText(ConfigPath))
     End Sub
 
     <Fact>

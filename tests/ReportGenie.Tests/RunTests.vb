@@ -1,3 +1,5 @@
+Imports System.Reflection
+Imports System.Xml
 Imports NPOI.HSSF.UserModel
 
 ''' <summary>Running statements and reports, and the exports they write.</summary>
@@ -24,6 +26,12 @@ Public Class RunTests
         End Using
     End Function
 
+    ''' <summary>Whether the connection that the last run used is still open.</summary>
+    Private Function ConnectionOpen() As Boolean
+        Dim connection As OdbcConnection = CType(GetType(Main).GetField("OdbcConn", BindingFlags.Instance Or BindingFlags.NonPublic).GetValue(form), OdbcConnection)
+        Return connection.State <> ConnectionState.Closed
+    End Function
+
     <Fact>
     Public Sub RunOnAStatementShowsItsRowsEvenWhenNotActive()
         Open(SalesConfig().Replace("<sql name=""Totals"" connection=""Sales DB"" active=""True"">", "<sql name=""Totals"" connection=""Sales DB"" active=""False"">"))
@@ -31,6 +39,7 @@ Public Class RunTests
         Assert.Equal(3, form.DataGridView1.RowCount)
         Assert.Equal("30", CStr(form.DataGridView1(1, 2).Value))
         Assert.Equal("You can now check the result in  Data Tab", form.statusbar.Text)
+        Assert.False(ConnectionOpen)
     End Sub
 
     <Fact>
@@ -40,6 +49,7 @@ Public Class RunTests
         Assert.StartsWith("SQL Error Notes ", form.statusbar.Text)
         Dim notes As sqlType = CType(CType(reports("Sales"), reportType).sqls("Notes"), sqlType)
         Assert.StartsWith("Database error:", notes.result)
+        Assert.False(ConnectionOpen)
     End Sub
 
     <Fact>
@@ -70,7 +80,7 @@ Public Class RunTests
             {"XML Spreadsheet", "Sales_" & Today & ".xls"}, {"TEXT (semicolon delimited)", "Sales_" & Today & ".txt"}, {"HTML Attachment", "Sales_" & Today & ".htm"}}
         Open()
         For Each format As String In files.Keys
-            File.WriteAllText(ConfigPath, SalesConfig(format, emails:=""))
+            File.WriteAllText(ConfigPath, SalesConfig(format, emails:="").Replace("SELECT region, amount FROM", "SELECT region || ' &amp; &lt;co&gt;' AS region, amount FROM"))
             form.btnReload.PerformClick()
             Run("reports", "Sales")
         Next
@@ -78,11 +88,15 @@ Public Class RunTests
         Assert.Equal(2, xml.Split({"<Worksheet ss:Name="}, StringSplitOptions.None).Length - 1)
         Assert.Contains("<Worksheet ss:Name='Notes'><Table>", xml)
         Assert.Contains("<Cell><Data ss:Type='String'>firstline</Data></Cell>", xml)
-        Assert.Contains(String.Join(Environment.NewLine, {"Totals", "region;amount;", "East;10;", "North;20;", "West;30;", ""}), File.ReadAllText(Path.Combine(ReportPath, files("TEXT (semicolon delimited)"))))
+        Dim workbook As New XmlDocument
+        workbook.LoadXml(xml)
+        Assert.Contains("East & <co>", workbook.InnerText)
+        Assert.Contains(String.Join(Environment.NewLine, {"Totals", "region;amount;", "East & <co>;10;", "North & <co>;20;", "West & <co>;30;", ""}), File.ReadAllText(Path.Combine(ReportPath, files("TEXT (semicolon delimited)"))))
         Assert.Contains("North; ;", File.ReadAllText(Path.Combine(ReportPath, files("TEXT (semicolon delimited)"))))
         Dim html As String = File.ReadAllText(Path.Combine(ReportPath, files("HTML Attachment")))
         Assert.Equal(2, html.Split({"<table border='1'>"}, StringSplitOptions.None).Length - 1)
         Assert.Contains("<tr><td>North</td><td>&nbsp;</td></tr>", html)
+        Assert.Contains("<tr><td>East &amp; &lt;co&gt;</td><td>10</td></tr>", html)
     End Sub
 
     <Fact>
@@ -101,5 +115,10 @@ Public Class RunTests
         Open(SalesConfig(emails:="").Replace("<sql name=""Totals""", "<sql name=""Sheet1"""))
         Run("reports", "Sales")
         Assert.Equal({"region|amount", "East|10", "North|20", "West|30"}, Sheets(Path.Combine(ReportPath, "Sales_" & Today & ".xls"))("Sheet1_1"))
+        ' Excel's sheet names hold at most 31 characters.
+        File.WriteAllText(ConfigPath, SalesConfig(emails:="").Replace("""Totals""", """Totals of every region in the sales table""").Replace("""Notes""", """Totals of every region in the sales notes"""))
+        form.btnReload.PerformClick()
+        Run("reports", "Sales")
+        Assert.Equal({"Sheet1", "Totals of every region in the s", "Totals of every region in the_1"}, Sheets(Path.Combine(ReportPath, "Sales_" & Today & ".xls")).Keys.OrderBy(Function(k) k, StringComparer.Ordinal))
     End Sub
 End Class
