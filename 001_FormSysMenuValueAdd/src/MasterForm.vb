@@ -275,7 +275,7 @@ Public Class MasterForm
         ''' first call.
         ''' </summary>
         Private mintCurrentPriorityMenuItem As Integer = -1
-        Private mingCurrentTransparencyMenuItem As Integer = -1
+        Private mintCurrentTransparencyMenuItem As Integer = -1
 
 
 #End Region
@@ -429,13 +429,13 @@ Public Class MasterForm
         Public Sub SetTransparency(ByVal Percent As Int16)
 
             '-- Remove check from any previously checked menu, if needed
-            If mingCurrentTransparencyMenuItem > -1 Then
-                CheckMenuItem(mintSystemMenu, mingCurrentTransparencyMenuItem, MF_UNCHECKED)
+            If mintCurrentTransparencyMenuItem > -1 Then
+                CheckMenuItem(mintSystemMenu, mintCurrentTransparencyMenuItem, MF_UNCHECKED)
             End If
 
 
             CheckMenuItem(mintSystemMenu, Percent + 10000, MF_CHECKED)
-            mingCurrentTransparencyMenuItem = Percent + 10000
+            mintCurrentTransparencyMenuItem = Percent + 10000
 
         End Sub
 

@@ -7,7 +7,7 @@ Public NotInheritable Class About
     ''' Load runs after InitializeComponent has applied the resource texts, so every assignment here
     ''' overrides the label and title text stored in the resources.
     ''' </summary>
-    Private Sub AboutBox1_Load(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles MyBase.Load
+    Private Sub About_Load(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles MyBase.Load
         ' Set the title of the form.
         Dim ApplicationTitle As String
         ' VB string comparison treats Nothing as equal to "", so a missing title also takes the

@@ -219,15 +219,15 @@ Partial Public Class Main
     End Sub
 
     Private Sub bntDeleteSQL_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles bntDeleteSQL.Click
-        Dim tmpReport As reportType, tmpSQL As sqlType, tmps As String
+        Dim tmpReport As reportType, tmpSQL As sqlType, uid As String
         If Mid(currentNode.Name, 1, 4) <> "sql " Then
             Exit Sub
         End If
         ' Node names look like "sql x,report,y". The report key is the text between the first and
         ' second comma. For example, "sql 2,Monthly,Totals" gives "Monthly". Without a second
         ' comma the Mid length becomes -1 and Mid throws.
-        tmps = Mid(currentNode.Name, InStr(currentNode.Name, ",") + 1) 'find out which report the sql works
-        tmpReport = CType(reports.Item(Mid(tmps, 1, InStr(tmps, ",") - 1)), reportType)
+        uid = Mid(currentNode.Name, InStr(currentNode.Name, ",") + 1) 'find out which report the sql works
+        tmpReport = CType(reports.Item(Mid(uid, 1, InStr(uid, ",") - 1)), reportType)
         ' A report whose ID is Nothing is treated as not found.
         If tmpReport.ID Is Nothing Then
             MsgBox("Cannot find associated report")

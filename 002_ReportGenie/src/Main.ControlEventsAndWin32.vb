@@ -566,7 +566,7 @@ Partial Public Class Main
         ''' uncheck.
         ''' </summary>
         Private mintCurrentPriorityMenuItem As Integer = -1
-        Private mingCurrentTransparencyMenuItem As Integer = -1
+        Private mintCurrentTransparencyMenuItem As Integer = -1
 
         ''' <summary>
         ''' The argument is a MenuIdentifier value for the single items, or the raw command ID
@@ -655,15 +655,15 @@ Partial Public Class Main
         End Sub
 
         Public Sub SetTransparency(ByVal Percent As Short)
-            If mingCurrentTransparencyMenuItem > -1 Then
+            If mintCurrentTransparencyMenuItem > -1 Then
                 ' uncheck current one
-                CheckMenuItem(mintSystemMenu, mingCurrentTransparencyMenuItem, MF_UNCHECKED)
+                CheckMenuItem(mintSystemMenu, mintCurrentTransparencyMenuItem, MF_UNCHECKED)
             End If
             ' The item ID is Percent + 10000, so Percent must be a multiple of 10 from 0 to
             ' 100 to match an item; 30 checks 10030, captioned "30%". Any other value checks
             ' no existing item but is still remembered as the current one.
             CheckMenuItem(mintSystemMenu, Percent + 10000, MF_CHECKED)
-            mingCurrentTransparencyMenuItem = Percent + 10000
+            mintCurrentTransparencyMenuItem = Percent + 10000
         End Sub
 
         ''' <summary>

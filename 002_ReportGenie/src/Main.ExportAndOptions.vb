@@ -22,7 +22,7 @@ Partial Public Class Main
         On Error GoTo ErrHandle
         Dim xheader As String
         Dim position As Integer
-        Dim itemtoSkip As Integer
+        Dim column As Integer
         Dim filecontent As String
         Dim xfooter As String
         Dim mypath As Object
@@ -86,8 +86,8 @@ Partial Public Class Main
         w_file.WriteLine("<Worksheet ss:Name='" + Net.WebUtility.HtmlEncode(Mid(name, 1, 31)) + "'><Table>")
         'Create header for spreadsheet
         w_file.WriteLine("<Row>")
-        For itemtoSkip = 0 To DataGridView1.Columns.Count - 1
-            w_file.WriteLine("<Cell><Data ss:Type='String'>" + Net.WebUtility.HtmlEncode(DataGridView1.Columns(itemtoSkip).Name) + "</Data></Cell>")
+        For column = 0 To DataGridView1.Columns.Count - 1
+            w_file.WriteLine("<Cell><Data ss:Type='String'>" + Net.WebUtility.HtmlEncode(DataGridView1.Columns(column).Name) + "</Data></Cell>")
         Next
         w_file.WriteLine("</Row>")
         ' Output data for each line
@@ -96,13 +96,13 @@ Partial Public Class Main
         For icount = 1 To DataGridView1.RowCount
             w_file.WriteLine("<Row>")
             statusbar.Text = name + ", Export row " + CStr(icount)
-            For itemtoSkip = 0 To DataGridView1.ColumnCount - 1
+            For column = 0 To DataGridView1.ColumnCount - 1
                 ' A DBNull cell becomes an empty string cell, so every row keeps one cell per
                 ' column.
-                If DataGridView1(itemtoSkip, icount - 1).Value Is DBNull.Value Then
+                If DataGridView1(column, icount - 1).Value Is DBNull.Value Then
                     w_file.WriteLine("<Cell><Data ss:Type='String'></Data></Cell>")
                 Else
-                    w_file.WriteLine("<Cell><Data ss:Type='String'>" + Net.WebUtility.HtmlEncode(takeOutChar(CStr(DataGridView1(itemtoSkip, icount - 1).Value), CStr(Chr(10)), "")) + "</Data></Cell>")
+                    w_file.WriteLine("<Cell><Data ss:Type='String'>" + Net.WebUtility.HtmlEncode(takeOutChar(CStr(DataGridView1(column, icount - 1).Value), CStr(Chr(10)), "")) + "</Data></Cell>")
                 End If
             Next
             w_file.WriteLine("</Row>")
@@ -142,7 +142,7 @@ ErrHandle:
                 Return False
             End If
         End If
-        Dim itemtoSkip As Integer
+        Dim column As Integer
         On Error GoTo ErrHandle
         Dim position As Integer
         Dim mypath As Object
@@ -174,22 +174,22 @@ ErrHandle:
         Dim w_file As StreamWriter = New StreamWriter(filename, True)
         w_file.Write(name)
         w_file.WriteLine()
-        For itemtoSkip = 0 To DataGridView1.Columns.Count - 1
+        For column = 0 To DataGridView1.Columns.Count - 1
             ' The delimiter follows every value, including the last column, so each line ends with
             ' a delimiter.
-            w_file.Write(DataGridView1.Columns(itemtoSkip).Name + delimited)
+            w_file.Write(DataGridView1.Columns(column).Name + delimited)
         Next
         w_file.WriteLine()
         Dim icount As Integer
         For icount = 1 To DataGridView1.RowCount
             statusbar.Text = name + ", Export row " + CStr(icount)
-            For itemtoSkip = 0 To DataGridView1.ColumnCount - 1
-                If DataGridView1(itemtoSkip, icount - 1).Value Is DBNull.Value Then
+            For column = 0 To DataGridView1.ColumnCount - 1
+                If DataGridView1(column, icount - 1).Value Is DBNull.Value Then
                     ' A DBNull cell is written as one space plus the delimiter, so the column
                     ' positions stay aligned.
                     w_file.Write(" " + delimited)
                 Else
-                    w_file.Write(takeOutChar(CStr(DataGridView1(itemtoSkip, icount - 1).Value), CStr(Chr(10)), "") + delimited)
+                    w_file.Write(takeOutChar(CStr(DataGridView1(column, icount - 1).Value), CStr(Chr(10)), "") + delimited)
                 End If
             Next
             w_file.WriteLine()
@@ -229,7 +229,7 @@ ErrHandle:
                 Return False
             End If
         End If
-        Dim itemtoSkip As Integer
+        Dim column As Integer
         On Error GoTo ErrHandle
         Dim position As Integer
         Dim mypath As Object
@@ -260,8 +260,8 @@ ErrHandle:
         ' or body element, so several reports stack in one file.
         Dim w_file As StreamWriter = New StreamWriter(filename, True)
         w_file.Write("<br><table border='1'><tr><td colspan='2'>" + Net.WebUtility.HtmlEncode(name) + "</td></tr><tr>")
-        For itemtoSkip = 0 To DataGridView1.Columns.Count - 1
-            w_file.Write("<td>" + Net.WebUtility.HtmlEncode(DataGridView1.Columns(itemtoSkip).Name) + "</td>")
+        For column = 0 To DataGridView1.Columns.Count - 1
+            w_file.Write("<td>" + Net.WebUtility.HtmlEncode(DataGridView1.Columns(column).Name) + "</td>")
         Next
         w_file.Write("</tr>")
         w_file.WriteLine()
@@ -269,12 +269,12 @@ ErrHandle:
         For icount = 1 To DataGridView1.RowCount
             statusbar.Text = name + ", Export row " + CStr(icount)
             w_file.Write("<tr>")
-            For itemtoSkip = 0 To DataGridView1.ColumnCount - 1
-                If DataGridView1(itemtoSkip, icount - 1).Value Is DBNull.Value Then
+            For column = 0 To DataGridView1.ColumnCount - 1
+                If DataGridView1(column, icount - 1).Value Is DBNull.Value Then
                     ' &nbsp; keeps an empty cell drawn with its border.
                     w_file.Write("<td>&nbsp;</td>")
                 Else
-                    w_file.Write("<td>" + Net.WebUtility.HtmlEncode(takeOutChar(CStr(DataGridView1(itemtoSkip, icount - 1).Value), CStr(Chr(10)), "")) + "</td>")
+                    w_file.Write("<td>" + Net.WebUtility.HtmlEncode(takeOutChar(CStr(DataGridView1(column, icount - 1).Value), CStr(Chr(10)), "")) + "</td>")
                 End If
             Next
             w_file.Write("</tr>")
@@ -344,10 +344,10 @@ ErrHandle:
         ' Creates the log file holding one empty line when it is missing, so a file exists at
         ' logPath afterwards.
         If File.Exists(My.Settings.logPath) = False Then
-            Dim objWattemptsead As StreamWriter = New StreamWriter(My.Settings.logPath, False)
-            objWattemptsead.WriteLine()
-            objWattemptsead.Flush()
-            objWattemptsead.Close()
+            Dim objWriter As StreamWriter = New StreamWriter(My.Settings.logPath, False)
+            objWriter.WriteLine()
+            objWriter.Flush()
+            objWriter.Close()
         End If
         registered = True
         PanelRegister.Visible = False
