@@ -103,12 +103,12 @@ Public Class MasterForm
                 oTrayIcon.Icon = Icon
                 oTrayIcon.Text = Text
                 oTrayIcon.Visible = True
-            Case 10000 To 10100
+            Case SubclassedSystemMenu.MenuIdentifier.ID_OPACITY_0 To SubclassedSystemMenu.MenuIdentifier.ID_OPACITY_100
                 ' Turns an opacity item ID back into a fraction: 10070 gives 70, and 70 / 100 sets
                 ' Opacity to 0.7. The menu check is then moved to the same item, so the window and
                 ' the menu agree.
-                Opacity = (CInt(ID) - 10000) / 100
-                oSysMenu.SetTransparency(CInt(ID) - 10000)
+                Opacity = (ID - SubclassedSystemMenu.MenuIdentifier.ID_OPACITY_0) / 100
+                oSysMenu.SetTransparency(ID - SubclassedSystemMenu.MenuIdentifier.ID_OPACITY_0)
             Case SubclassedSystemMenu.MenuIdentifier.ID_PRIORITY_LOWEST
                 System.Diagnostics.Process.GetCurrentProcess.PriorityClass = System.Diagnostics.ProcessPriorityClass.Idle
             Case SubclassedSystemMenu.MenuIdentifier.ID_PRIORITY_BELOW_NORMAL
@@ -128,10 +128,7 @@ Public Class MasterForm
 
 
         '-- Since the priority level could have been set differently by the system, read it back after a priority change
-        If ID >= 1021 And ID <= 1026 Then
-            ' The range 1021 to 1026 covers exactly the six priority IDs in MenuIdentifier.
-            ' Renumbering them means changing this test, the Case 1021 To 1026 in WndProc and the
-            ' priority array together.
+        If ID >= SubclassedSystemMenu.MenuIdentifier.ID_PRIORITY_LOWEST And ID <= SubclassedSystemMenu.MenuIdentifier.ID_PRIORITY_REAL_TIME Then
             oSysMenu.SetPriority(Process.GetCurrentProcess.PriorityClass)
 
         End If
@@ -434,8 +431,8 @@ Public Class MasterForm
             End If
 
 
-            CheckMenuItem(mintSystemMenu, Percent + 10000, MF_CHECKED)
-            mintCurrentTransparencyMenuItem = Percent + 10000
+            CheckMenuItem(mintSystemMenu, Percent + MenuIdentifier.ID_OPACITY_0, MF_CHECKED)
+            mintCurrentTransparencyMenuItem = Percent + MenuIdentifier.ID_OPACITY_0
 
         End Sub
 
@@ -478,10 +475,10 @@ Public Class MasterForm
                     RaiseEvent MenuClicked(MenuIdentifier.ID_SCREENSHOT)
                 Case MenuIdentifier.ID_MINIMIZE_TO_TRAY
                     RaiseEvent MenuClicked(MenuIdentifier.ID_MINIMIZE_TO_TRAY)
-                Case 10000 To 10100
+                Case MenuIdentifier.ID_OPACITY_0 To MenuIdentifier.ID_OPACITY_100
                     RaiseEvent MenuClicked(m.WParam.ToInt32)
 
-                Case 1021 To 1026
+                Case MenuIdentifier.ID_PRIORITY_LOWEST To MenuIdentifier.ID_PRIORITY_REAL_TIME
                     RaiseEvent MenuClicked(m.WParam.ToInt32)
                 Case Else
 

@@ -552,14 +552,12 @@ Partial Public Class Main
         ''' and order. New Integer(10) gives 11 elements, indices 0 to 10, and each value is
         ''' 10000 + 10 × i.
         ''' </summary>
-        Private arrayOpacityValues As Integer() = New Integer(10) {10000, 10010, 10020, 10030, 10040, 10050, 10060, 10070, 10080, 10090, 10100}
+        Private arrayOpacityValues As Integer() = New Integer(10) {MenuIdentifier.ID_OPACITY_0, MenuIdentifier.ID_OPACITY_10, MenuIdentifier.ID_OPACITY_20, MenuIdentifier.ID_OPACITY_30, MenuIdentifier.ID_OPACITY_40, MenuIdentifier.ID_OPACITY_50, MenuIdentifier.ID_OPACITY_60, MenuIdentifier.ID_OPACITY_70, MenuIdentifier.ID_OPACITY_80, MenuIdentifier.ID_OPACITY_90, MenuIdentifier.ID_OPACITY_100}
         Private arrayOpacityCaptions As String() = New String(10) {"0% Transparent", "10%", "20%", "30%", "40%", "50%", "60%", "70%", "80%", "90%", "100% Opaque"}
         ''' <summary>
-        ''' SetPriority checks these same IDs by hard-coded number, so changing an ID here needs
-        ''' the same change there. 1021, captioned "Lowest", is the item used for
-        ''' ProcessPriorityClass.Idle.
+        ''' ID_PRIORITY_LOWEST, captioned "Lowest", is the item used for ProcessPriorityClass.Idle.
         ''' </summary>
-        Private arrayPriorityValues As Integer() = New Integer(5) {1026, 1025, 1024, 1023, 1022, 1021}
+        Private arrayPriorityValues As Integer() = New Integer(5) {MenuIdentifier.ID_PRIORITY_REAL_TIME, MenuIdentifier.ID_PRIORITY_HIGH, MenuIdentifier.ID_PRIORITY_ABOVE_NORMAL, MenuIdentifier.ID_PRIORITY_NORMAL, MenuIdentifier.ID_PRIORITY_BELOW_NORMAL, MenuIdentifier.ID_PRIORITY_LOWEST}
         Private arrayPriorityCaptions As String() = New String(5) {"Realtime", "High", "Above Normal", "Normal", "Below Normal", "Lowest"}
         ''' <summary>
         ''' -1 means no priority item is checked yet, so the first SetPriority has nothing to
@@ -634,23 +632,23 @@ Partial Public Class Main
             End If
             Select Case PriorityClass
                 Case ProcessPriorityClass.AboveNormal
-                    CheckMenuItem(mintSystemMenu, 1024, MF_CHECKED)
-                    mintCurrentPriorityMenuItem = 1024
+                    CheckMenuItem(mintSystemMenu, MenuIdentifier.ID_PRIORITY_ABOVE_NORMAL, MF_CHECKED)
+                    mintCurrentPriorityMenuItem = MenuIdentifier.ID_PRIORITY_ABOVE_NORMAL
                 Case ProcessPriorityClass.BelowNormal
-                    CheckMenuItem(mintSystemMenu, 1022, MF_CHECKED)
-                    mintCurrentPriorityMenuItem = 1022
+                    CheckMenuItem(mintSystemMenu, MenuIdentifier.ID_PRIORITY_BELOW_NORMAL, MF_CHECKED)
+                    mintCurrentPriorityMenuItem = MenuIdentifier.ID_PRIORITY_BELOW_NORMAL
                 Case ProcessPriorityClass.High
-                    CheckMenuItem(mintSystemMenu, 1025, MF_CHECKED)
-                    mintCurrentPriorityMenuItem = 1025
+                    CheckMenuItem(mintSystemMenu, MenuIdentifier.ID_PRIORITY_HIGH, MF_CHECKED)
+                    mintCurrentPriorityMenuItem = MenuIdentifier.ID_PRIORITY_HIGH
                 Case ProcessPriorityClass.Idle
-                    CheckMenuItem(mintSystemMenu, 1021, MF_CHECKED)
-                    mintCurrentPriorityMenuItem = 1021
+                    CheckMenuItem(mintSystemMenu, MenuIdentifier.ID_PRIORITY_LOWEST, MF_CHECKED)
+                    mintCurrentPriorityMenuItem = MenuIdentifier.ID_PRIORITY_LOWEST
                 Case ProcessPriorityClass.Normal
-                    CheckMenuItem(mintSystemMenu, 1023, MF_CHECKED)
-                    mintCurrentPriorityMenuItem = 1023
+                    CheckMenuItem(mintSystemMenu, MenuIdentifier.ID_PRIORITY_NORMAL, MF_CHECKED)
+                    mintCurrentPriorityMenuItem = MenuIdentifier.ID_PRIORITY_NORMAL
                 Case ProcessPriorityClass.RealTime
-                    CheckMenuItem(mintSystemMenu, 1026, MF_CHECKED)
-                    mintCurrentPriorityMenuItem = 1026
+                    CheckMenuItem(mintSystemMenu, MenuIdentifier.ID_PRIORITY_REAL_TIME, MF_CHECKED)
+                    mintCurrentPriorityMenuItem = MenuIdentifier.ID_PRIORITY_REAL_TIME
             End Select
         End Sub
 
@@ -662,18 +660,18 @@ Partial Public Class Main
             ' The item ID is Percent + 10000, so Percent must be a multiple of 10 from 0 to
             ' 100 to match an item; 30 checks 10030, captioned "30%". Any other value checks
             ' no existing item but is still remembered as the current one.
-            CheckMenuItem(mintSystemMenu, Percent + 10000, MF_CHECKED)
-            mintCurrentTransparencyMenuItem = Percent + 10000
+            CheckMenuItem(mintSystemMenu, Percent + MenuIdentifier.ID_OPACITY_0, MF_CHECKED)
+            mintCurrentTransparencyMenuItem = Percent + MenuIdentifier.ID_OPACITY_0
         End Sub
 
         ''' <summary>
-        ''' Only the check mark on item 1001 changes; nothing here alters the window's z-order.
+        ''' Only the check mark on item ID_ON_TOP changes; nothing here alters the window's z-order.
         ''' </summary>
         Public Sub SetAlwaysOnTop(ByVal AlwaysOnTop As Boolean)
             If AlwaysOnTop Then
-                CheckMenuItem(mintSystemMenu, 1001, MF_CHECKED)
+                CheckMenuItem(mintSystemMenu, MenuIdentifier.ID_ON_TOP, MF_CHECKED)
             Else
-                CheckMenuItem(mintSystemMenu, 1001, MF_UNCHECKED)
+                CheckMenuItem(mintSystemMenu, MenuIdentifier.ID_ON_TOP, MF_UNCHECKED)
             End If
         End Sub
 
@@ -691,18 +689,18 @@ Partial Public Class Main
                     MyBase.WndProc(m)
                     ' check in case user selects ServiceControl members
                     Select Case m.WParam.ToInt32
-                        Case 1001
+                        Case MenuIdentifier.ID_ON_TOP
                             RaiseEvent MenuClicked(ReportGenie.Main.SubclassedSystemMenu.MenuIdentifier.ID_ON_TOP)
-                        Case 1031
+                        Case MenuIdentifier.ID_SCREENSHOT
                             RaiseEvent MenuClicked(ReportGenie.Main.SubclassedSystemMenu.MenuIdentifier.ID_SCREENSHOT)
-                        Case 1030
+                        Case MenuIdentifier.ID_MINIMIZE_TO_TRAY
                             RaiseEvent MenuClicked(ReportGenie.Main.SubclassedSystemMenu.MenuIdentifier.ID_MINIMIZE_TO_TRAY)
                         ' The raw command ID is raised, not a percent. A handler gets 10000 to
                         ' 10100 and subtracts 10000, so 10070 means 70.
-                        Case 10000 To 10100
+                        Case MenuIdentifier.ID_OPACITY_0 To MenuIdentifier.ID_OPACITY_100
                             ' Transparency, tenth precision
                             RaiseEvent MenuClicked(m.WParam.ToInt32())
-                        Case 1021 To 1026
+                        Case MenuIdentifier.ID_PRIORITY_LOWEST To MenuIdentifier.ID_PRIORITY_REAL_TIME
                             ' Priority setting
                             RaiseEvent MenuClicked(m.WParam.ToInt32)
                     End Select
@@ -726,9 +724,9 @@ Partial Public Class Main
 
             AddTransparencySubMenu(mintSystemMenu)
 
-            If AppendToSystemMenuEx(mintSystemMenu, "Always On Top", 1001) = False Then Return False
-            If AppendToSystemMenuEx(mintSystemMenu, "Minimize To Tray", 1030) = False Then Return False
-            If AppendToSystemMenuEx(mintSystemMenu, "Screenshot", 1031) = False Then Return False
+            If AppendToSystemMenuEx(mintSystemMenu, "Always On Top", MenuIdentifier.ID_ON_TOP) = False Then Return False
+            If AppendToSystemMenuEx(mintSystemMenu, "Minimize To Tray", MenuIdentifier.ID_MINIMIZE_TO_TRAY) = False Then Return False
+            If AppendToSystemMenuEx(mintSystemMenu, "Screenshot", MenuIdentifier.ID_SCREENSHOT) = False Then Return False
             Return True
         End Function
 

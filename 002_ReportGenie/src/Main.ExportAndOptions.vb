@@ -102,7 +102,7 @@ Partial Public Class Main
                 If DataGridView1(column, icount - 1).Value Is DBNull.Value Then
                     w_file.WriteLine("<Cell><Data ss:Type='String'></Data></Cell>")
                 Else
-                    w_file.WriteLine("<Cell><Data ss:Type='String'>" + Net.WebUtility.HtmlEncode(takeOutChar(CStr(DataGridView1(column, icount - 1).Value), CStr(Chr(10)), "")) + "</Data></Cell>")
+                    w_file.WriteLine("<Cell><Data ss:Type='String'>" + Net.WebUtility.HtmlEncode(takeOutChar(CStr(DataGridView1(column, icount - 1).Value), vbLf, "")) + "</Data></Cell>")
                 End If
             Next
             w_file.WriteLine("</Row>")
@@ -189,7 +189,7 @@ ErrHandle:
                     ' positions stay aligned.
                     w_file.Write(" " + delimited)
                 Else
-                    w_file.Write(takeOutChar(CStr(DataGridView1(column, icount - 1).Value), CStr(Chr(10)), "") + delimited)
+                    w_file.Write(takeOutChar(CStr(DataGridView1(column, icount - 1).Value), vbLf, "") + delimited)
                 End If
             Next
             w_file.WriteLine()
@@ -274,7 +274,7 @@ ErrHandle:
                     ' &nbsp; keeps an empty cell drawn with its border.
                     w_file.Write("<td>&nbsp;</td>")
                 Else
-                    w_file.Write("<td>" + Net.WebUtility.HtmlEncode(takeOutChar(CStr(DataGridView1(column, icount - 1).Value), CStr(Chr(10)), "")) + "</td>")
+                    w_file.Write("<td>" + Net.WebUtility.HtmlEncode(takeOutChar(CStr(DataGridView1(column, icount - 1).Value), vbLf, "")) + "</td>")
                 End If
             Next
             w_file.Write("</tr>")

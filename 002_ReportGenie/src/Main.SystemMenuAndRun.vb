@@ -89,11 +89,11 @@ Partial Public Class Main
 
             ' Menu IDs from 10000 to 10100 carry an opacity percentage as an offset, so 10075
             ' gives Opacity 0.75 and passes 75 to the subclass.
-            Case 10000 To 10100
+            Case SubclassedSystemMenu.MenuIdentifier.ID_OPACITY_0 To SubclassedSystemMenu.MenuIdentifier.ID_OPACITY_100
 
-                Me.Opacity = (ID - 10000) / 100
+                Me.Opacity = (ID - SubclassedSystemMenu.MenuIdentifier.ID_OPACITY_0) / 100
                 'And let the subclass know the value that they've chosen
-                oSysMenu.SetTransparency(CShort(ID - 10000))
+                oSysMenu.SetTransparency(CShort(ID - SubclassedSystemMenu.MenuIdentifier.ID_OPACITY_0))
 
             Case SubclassedSystemMenu.MenuIdentifier.ID_PRIORITY_LOWEST
                 'Sets us to Idle
@@ -112,7 +112,7 @@ Partial Public Class Main
         End Select
 
         'Refresh the priority shown in the menu
-        If ID >= 1021 And ID <= 1026 Then
+        If ID >= SubclassedSystemMenu.MenuIdentifier.ID_PRIORITY_LOWEST And ID <= SubclassedSystemMenu.MenuIdentifier.ID_PRIORITY_REAL_TIME Then
             oSysMenu.SetPriority(Process.GetCurrentProcess.PriorityClass)
         End If
 

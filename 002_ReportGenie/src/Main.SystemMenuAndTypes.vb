@@ -94,7 +94,7 @@ Partial Public Class Main
             SubMenuHandle = CreatePopupMenu
 
             For i = 0 To arrayOpacityValues.Length - 1
-                AppendMenu(SubMenuHandle, 0, arrayOpacityValues(i), arrayOpacityCaptions(i))
+                AppendMenu(SubMenuHandle, MF_STRING, arrayOpacityValues(i), arrayOpacityCaptions(i))
             Next
 
             ' With MF_POPUP, AppendMenu reads the third argument as a menu handle instead of an
@@ -140,7 +140,7 @@ Partial Public Class Main
         Private Function AppendToSystemMenuEx(ByVal intHandle As Integer, ByVal strText As String, ByVal ItemID As Integer) As Boolean
             Dim intReturnCode As Object
             Try
-                intReturnCode = AppendMenu(intHandle, 0, ItemID, strText)
+                intReturnCode = AppendMenu(intHandle, MF_STRING, ItemID, strText)
                 ' Only a return of exactly 1 counts as success; any other value, or an exception,
                 ' gives False.
                 If intReturnCode = 1 Then
@@ -158,10 +158,10 @@ Partial Public Class Main
             Dim intReturnCode As Object
             Try
                 intReturnCode = AppendMenu(intHandle, MF_POPUP, ItemID, "Papa")
-                intReturnCode = AppendMenu(ItemID, 0, ItemID + 1, "Child1")
-                AppendMenu(ItemID, 0, ItemID + 2, "Child2")
-                AppendMenu(ItemID, 0, ItemID + 3, "Child3")
-                AppendMenu(ItemID, 0, ItemID + 4, "Child4")
+                intReturnCode = AppendMenu(ItemID, MF_STRING, ItemID + 1, "Child1")
+                AppendMenu(ItemID, MF_STRING, ItemID + 2, "Child2")
+                AppendMenu(ItemID, MF_STRING, ItemID + 3, "Child3")
+                AppendMenu(ItemID, MF_STRING, ItemID + 4, "Child4")
                 If intReturnCode = 1 Then
                     'Adding the menu item was successfull
                     AppendToSystemSubMenu = True
