@@ -299,12 +299,9 @@ Public Class MasterForm
         Public Sub New(ByVal intWindowHandle As Integer, ByVal strMenuItemText As String)
 
             MyBase.New()
-            Dim oIntPtr As IntPtr
-
-            oIntPtr = New IntPtr(intWindowHandle)
 
             '-- Assign handle to underlying window for hooking WndProc routine
-            AssignHandle(oIntPtr)
+            AssignHandle(New IntPtr(intWindowHandle))
 
             '-- Cache window handle and menu item text
             mintHandle = intWindowHandle
@@ -330,12 +327,8 @@ Public Class MasterForm
 
             MyBase.New()
 
-            Dim oIntPtr As IntPtr
-
-            oIntPtr = New IntPtr(intWindowHandle)
-
             '-- Assign handle to underlying window for hooking WndProc routine
-            AssignHandle(oIntPtr)
+            AssignHandle(New IntPtr(intWindowHandle))
 
             '-- Cache window handle
             mintHandle = intWindowHandle
@@ -359,16 +352,12 @@ Public Class MasterForm
             MyBase.New()
 
             Dim intTempHandle As Integer
-            Dim oIntPtr As IntPtr
 
-            oIntPtr = oForm.Handle
-
-            intTempHandle = oIntPtr.ToInt32
+            intTempHandle = oForm.Handle.ToInt32
 
 
             '-- Assign handle to underlying window for hooking WndProc routine
-            oIntPtr = New IntPtr(intTempHandle)
-            AssignHandle(oIntPtr)
+            AssignHandle(oForm.Handle)
 
             '-- Cache window handle
             mintHandle = intTempHandle
@@ -519,17 +508,16 @@ Public Class MasterForm
         Private Sub MyStuff(ByVal SysMenuHandle As Integer)
 
             Dim ContextMenuHandle As Integer
-            Dim intRet As Integer
 
             ContextMenuHandle = CreatePopupMenu()
 
-            intRet = AppendMenu(ContextMenuHandle, MF_STRING, &H6004, "Edit...")
+            AppendMenu(ContextMenuHandle, MF_STRING, &H6004, "Edit...")
 
 
-            intRet = AppendMenu(ContextMenuHandle, MF_STRING, &H6005, "Paste...")
+            AppendMenu(ContextMenuHandle, MF_STRING, &H6005, "Paste...")
 
 
-            intRet = AppendMenu(SysMenuHandle, MF_POPUP, ContextMenuHandle, "Sub Menu...")
+            AppendMenu(SysMenuHandle, MF_POPUP, ContextMenuHandle, "Sub Menu...")
 
         End Sub
 
@@ -540,7 +528,6 @@ Public Class MasterForm
         Private Sub AddPrioritySubMenu(ByVal SysMenuHandle As Integer)
 
             Dim ContextMenuHandle As Integer
-            Dim intRet As Integer
             Dim I As Integer
 
 
@@ -551,11 +538,11 @@ Public Class MasterForm
             '-- Enumerate the Priority Value array adding each element as another
             '   item in our popup submenu
             For I = 0 To arrayPriorityValues.Length - 1
-                intRet = AppendMenu(ContextMenuHandle, MF_STRING, arrayPriorityValues(I), arrayPriorityCaptions(I))
+                AppendMenu(ContextMenuHandle, MF_STRING, arrayPriorityValues(I), arrayPriorityCaptions(I))
             Next I
 
             '-- Add submenu to system menu
-            intRet = AppendMenu(SysMenuHandle, MF_POPUP, ContextMenuHandle, "Priority")
+            AppendMenu(SysMenuHandle, MF_POPUP, ContextMenuHandle, "Priority")
 
         End Sub
 
@@ -563,7 +550,6 @@ Public Class MasterForm
 
 
             Dim ContextMenuHandle As Integer
-            Dim intRet As Integer
             Dim I As Integer
 
 
@@ -573,11 +559,11 @@ Public Class MasterForm
             '-- Enumerate the opacity Value array adding each element as another
             '   item in our popup submenu
             For I = 0 To arrayOpacityValues.Length - 1
-                intRet = AppendMenu(ContextMenuHandle, MF_STRING, CInt(arrayOpacityValues(I)), arrayOpacityCaptions(I))
+                AppendMenu(ContextMenuHandle, MF_STRING, arrayOpacityValues(I), arrayOpacityCaptions(I))
             Next I
 
             '-- Add submenu to system menu
-            intRet = AppendMenu(SysMenuHandle, MF_POPUP, ContextMenuHandle, "Transparency")
+            AppendMenu(SysMenuHandle, MF_POPUP, ContextMenuHandle, "Transparency")
 
 
         End Sub
@@ -808,7 +794,6 @@ Public Class MasterForm
             Dim hDestDC As Integer
             Dim hSrcDC As Integer
             Dim hDestBMP As Integer
-            Dim hSrcBMP As Integer
             Dim hOldSrcBMP As Integer
             Dim oGrabbedBitmap As Bitmap
 

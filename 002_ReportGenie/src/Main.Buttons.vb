@@ -417,7 +417,6 @@ Partial Public Class Main
             ' Cancelling the input box returns an empty string, and To.Add then throws into the
             ' Catch below.
             Dim Mail_To As String = Trim(InputBox("Please enter the email address for test", "Email Test"))
-            Dim Report1 As String = My.Settings.logPath
 
             If RbMailSettingSMTP.Checked Then
                 If Trim(txtMailServer.Text).Length < 3 Then
@@ -443,7 +442,7 @@ Partial Public Class Main
                 oMessage.To.Add(Mail_To)
 
                 ' The log file is the test attachment, so a missing log file makes the send fail.
-                oMessage.Attachments.Add(New Attachment(Trim(Report1)))
+                oMessage.Attachments.Add(New Attachment(Trim(My.Settings.logPath)))
 
                 ' Explicit credentials are used only when both user and password are non-blank.
                 ' Otherwise the current Windows credentials are used.
@@ -498,7 +497,7 @@ Partial Public Class Main
                     MAPIMessage.RecipDisplayName = Mail_To
                     ' Resolves the typed address against the address book before sending.
                     MAPIMessage.ResolveName()
-                    MAPIMessage.AttachmentPathName = Trim(Report1)
+                    MAPIMessage.AttachmentPathName = Trim(My.Settings.logPath)
                     MAPIMessage.Send()
                 Finally
                     MAPISession.SignOff()

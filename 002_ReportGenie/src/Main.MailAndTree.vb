@@ -29,7 +29,6 @@ Partial Public Class Main
 
         Try
 
-        report = reports.Item(report_name)
         If report.ID Is Nothing Then Exit Function
 
         
@@ -199,14 +198,9 @@ Partial Public Class Main
             Case "outlook"
                 Dim objOutlook As New Outlook.Application
                 Dim objOutlookMsg As Outlook.MailItem
-                Dim strBody As String
-                Dim objOutlookAttach As Outlook.Attachments
 
                 ' 0 is the Outlook mail item type.
                 objOutlookMsg = objOutlook.CreateItem(0)
-
-                strBody = objOutlookMsg.Body.Length
-                objOutlookAttach = objOutlookMsg.Attachments
 
                 If report.appendSubject = "" Then
                     objOutlookMsg.Subject = report.subject
@@ -248,7 +242,6 @@ Partial Public Class Main
 
                 objOutlook = Nothing
                 objOutlookMsg = Nothing
-                objOutlookAttach = Nothing
 
         End Select
 

@@ -171,8 +171,7 @@ Partial Public Class Main
                     da.Fill(ds)
 
 
-                    Dim dtview As New DataView()
-                    dtview = New DataView(ds.Tables("temp"))
+                    Dim dtview As New DataView(ds.Tables("temp"))
                     dtview.AllowDelete = False
                     dtview.AllowEdit = False
                     dtview.AllowNew = False
@@ -201,8 +200,7 @@ Partial Public Class Main
                     da.TableMappings.Add("Table", "temp")
                     da.Fill(ds)
 
-                    Dim dtview As New DataView()
-                    dtview = New DataView(ds.Tables("temp"))
+                    Dim dtview As New DataView(ds.Tables("temp"))
                     dtview.AllowDelete = False
                     dtview.AllowEdit = False
                     dtview.AllowNew = False

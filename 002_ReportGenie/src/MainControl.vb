@@ -20,7 +20,7 @@ Partial Public Class Main
     Dim Item As Object
 
     objShell = CreateObject("Shell.Application")
-    [NameSpace] = objShell.NameSpace(CInt(&H3))
+    [NameSpace] = objShell.NameSpace(&H3)
     Items = [NameSpace].Items
     Dim Found As Boolean
     Found = False
@@ -144,8 +144,7 @@ Partial Public Class Main
         da.TableMappings.Add("Table", "temp")
         ' Fill opens the closed connection and closes it again itself.
         da.Fill(ds)
-        Dim dv As DataView = New DataView()
-        dv = New DataView(ds.Tables("temp"))
+        Dim dv As DataView = New DataView(ds.Tables("temp"))
         ' The view is read-only, so grid edits cannot alter the test result.
         dv.AllowDelete = False
         dv.AllowEdit = False
@@ -158,8 +157,7 @@ Partial Public Class Main
         Dim ds As DataSet = New DataSet()
         da.TableMappings.Add("Table", "temp")
         da.Fill(ds)
-        Dim dv As DataView = New DataView()
-        dv = New DataView(ds.Tables("temp"))
+        Dim dv As DataView = New DataView(ds.Tables("temp"))
         dv.AllowDelete = False
         dv.AllowEdit = False
         dv.AllowNew = False
@@ -204,7 +202,7 @@ Partial Public Class Main
         End If
         myreport.name = (Mid(txtReportName.Text, 1, 30))
         myreport.emails = txtReportEmail.Text
-        myreport.active = chkReportActive.Checked.ToString
+        myreport.active = chkReportActive.Checked
         myreport.subject = txtReportSubject.Text
         myreport.format = cboReportFormat.Text
         ' The suffix pattern is two-digit day, two-digit month and four-digit year.
@@ -225,7 +223,7 @@ Partial Public Class Main
           myreport = reports(currentNode.Text)
           myreport.name = (Mid(txtReportName.Text, 1, 30))
           myreport.emails = txtReportEmail.Text
-          myreport.active = chkReportActive.Checked.ToString
+          myreport.active = chkReportActive.Checked
           myreport.subject = txtReportSubject.Text
           myreport.format = cboReportFormat.Text
           myreport.appendFileName = If(chkReportNameAppendDate.Checked, "dd-MM-yyyy", "")
