@@ -173,7 +173,7 @@ Partial Public Class Main
             Dim WindowHeight As Long
 
             ''//  Make sure we were passed a valid hWnd (not zero):
-            If -(hWnd <> 0) And IsWindow(hWnd) Then
+            If hWnd <> 0 And IsWindow(hWnd) Then
 
                 ''// Next get a device context for the window:
 
@@ -690,11 +690,11 @@ Partial Public Class Main
                     ' check in case user selects ServiceControl members
                     Select Case m.WParam.ToInt32
                         Case MenuIdentifier.ID_ON_TOP
-                            RaiseEvent MenuClicked(ReportGenie.Main.SubclassedSystemMenu.MenuIdentifier.ID_ON_TOP)
+                            RaiseEvent MenuClicked(MenuIdentifier.ID_ON_TOP)
                         Case MenuIdentifier.ID_SCREENSHOT
-                            RaiseEvent MenuClicked(ReportGenie.Main.SubclassedSystemMenu.MenuIdentifier.ID_SCREENSHOT)
+                            RaiseEvent MenuClicked(MenuIdentifier.ID_SCREENSHOT)
                         Case MenuIdentifier.ID_MINIMIZE_TO_TRAY
-                            RaiseEvent MenuClicked(ReportGenie.Main.SubclassedSystemMenu.MenuIdentifier.ID_MINIMIZE_TO_TRAY)
+                            RaiseEvent MenuClicked(MenuIdentifier.ID_MINIMIZE_TO_TRAY)
                         ' The raw command ID is raised, not a percent. A handler gets 10000 to
                         ' 10100 and subtracts 10000, so 10070 means 70.
                         Case MenuIdentifier.ID_OPACITY_0 To MenuIdentifier.ID_OPACITY_100

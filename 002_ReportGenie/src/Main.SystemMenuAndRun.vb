@@ -68,7 +68,7 @@ Partial Public Class Main
 
     End Sub
 
-    Private Sub oSysMenu_MenuClicked(ByVal ID As ReportGenie.Main.SubclassedSystemMenu.MenuIdentifier) Handles oSysMenu.MenuClicked
+    Private Sub oSysMenu_MenuClicked(ByVal ID As SubclassedSystemMenu.MenuIdentifier) Handles oSysMenu.MenuClicked
         Select Case ID
             Case SubclassedSystemMenu.MenuIdentifier.ID_ON_TOP
                 'Boolean, so we just toggle it
